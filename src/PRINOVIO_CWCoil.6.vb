@@ -1,0 +1,138 @@
+Option Compare Text
+Option Strict Off
+Option Explicit On
+
+Partial Public Class PRINOVIO_CWCoil
+
+    ''' <summary>
+    ''' The own rating engine: finds the capacity per bank whose required external area,
+    ''' GetTotalExternalArea, equals the coil's surface, then fills the calculated results.
+    ''' </summary>
+    Private Sub GetCapacity()
+        Dim sngQt, sngQtLow, sngQtHigh As Single
+        Dim dblCoilSurface, dblSpecHeat, dblDensity As Double
+        Dim dblBoundaryDB, dblBoundaryEnth As Double
+        Dim intPass As Integer
+
+        CalculateConstantStuff()
+        If bolConfigurationError Then Exit Sub
+
+        ' A rating or selection sets the circuits; otherwise a full circuit (ratio 1) has one
+        ' circuit per tube in a row.
+        If intNumberOfCircuits <= 0 Then
+            intNumberOfCircuits = CShort(clsPhysConfig.TubesInRow * sngCircuitRatio)
+            CalculateConstantStuff()
+        End If
+
+        dblCoilSurface = clsPhysConfig.A0OverAfNr * sngFaceArea * intRows
+
+        ' With CalcGPM the fluid rises WaterDT, so its properties are taken at EWT + WaterDT / 2.
+        If bolCalcGPM Then
+            dblSpecHeat = GlycolSpecificHeat(sngEWT + sngWaterDT / 2)
+            dblDensity = GlycolSpecificGravity(sngEWT + sngWaterDT / 2) / 62.4
+        End If
+
+        ' The area a capacity needs; a capacity the coil cannot give counts as needing endless area.
+        Dim trialArea = Function(qtValue As Single) As Double
+                            If bolCalcGPM Then sngGPM = qtValue * intNumberOfBanks / (500 * dblSpecHeat * dblDensity * sngWaterDT)
+                            Dim dblArea As Double = GetTotalExternalArea(qtValue)
+                            Return If(bolCapTooHigh Or dblArea <= 0, Double.MaxValue, dblArea)
+                        End Function
+
+        ' GetRatingCapFirstGuess gives MBH; double it until it needs more than the coil's surface,
+        ' then halve the bracket to 0.1 %.
+        sngCalcInitialTotalHeatGuess = CSng(GetRatingCapFirstGuess() * 1000)
+        sngQtHigh = sngCalcInitialTotalHeatGuess
+        Do While trialArea(sngQtHigh) < dblCoilSurface And intPass < 30
+            sngQtLow = sngQtHigh
+            sngQtHigh *= 2
+            intPass += 1
+        Loop
+        Do While sngQtHigh - sngQtLow > 0.001 * sngQtHigh
+            sngQt = (sngQtLow + sngQtHigh) / 2
+            If trialArea(sngQt) < dblCoilSurface Then sngQtLow = sngQt Else sngQtHigh = sngQt
+        Loop
+        sngQt = sngQtLow
+        trialArea(sngQt)
+        WriteToDebugLog("GetCapacity() - Qt per bank = " & sngQt & " Btu/h, GPM = " & sngGPM, False)
+
+        sngCalcQt = sngQt
+        sngCalcTotalQt = sngQt * intNumberOfBanks
+
+        ' The dry section cools the air to the wet/dry boundary; the wet section then approaches
+        ' its surface temperature.
+        If bolFullyDry Then
+            sngCalcLDB = sngEDB - sngQt / (0.243 * sngAirMassFlow)
+        Else
+            dblBoundaryEnth = If(bolFullyWet, dblEnteringAirEnth, dblAirEnthalpyBoun)
+            dblBoundaryDB = sngEDB - (dblEnteringAirEnth - dblBoundaryEnth) / 0.243
+            sngCalcLDB = WetSectionLDB(dblBoundaryDB, dblBoundaryEnth, dblWetCoilArea)
+        End If
+        sngCalcQs = Math.Min(sngQt, 0.243 * sngAirMassFlow * (sngEDB - sngCalcLDB))
+        sngCalcTotalQs = sngCalcQs * intNumberOfBanks
+        sngCalcLWB = LeavingWetBulb(sngCalcLDB, dblLeavingAirEnth)
+
+        ' The air-side flux at the fluid's entry crosses the fin metal to reach the tube wall.
+        tubeWallSurfaceTemp = finSurfaceTemp - (dblLeavingAirEnth - Enthalpy(sngBP, finSurfaceTemp, finSurfaceTemp)) / (0.243 * dblRaW) * dblRmW
+
+        sngAirsidePD = AirPDrop.GetPD(sngStdFaceVelocity, intRows, intFPI, strTubeDia, Not bolFullyDry)
+        sngTubesidePD = FluidPDrop.GetPD(sngGlycolVelocity, clsPhysConfig.TubeID, CSng(clsPhysConfig.TubesInRow * intRows / intNumberOfCircuits), _
+                                         sngFinLength, dblReynoldsNum, GlycolSpecificGravity(dblMeanGT) / 62.4)
+
+        strGlycolNotice = CheckGlycolPercent()
+        Select Case FluidVelocityStatus()
+            Case 2
+                strFluidVelocityNotice = String.Format("Fluid velocity of {0:0.00} ft/s is below the minimum of {1} ft/s.", sngGlycolVelocity, cstCoolminWV)
+            Case 4
+                strFluidVelocityNotice = String.Format("Fluid velocity of {0:0.00} ft/s is above the maximum of {1} ft/s.", sngGlycolVelocity, cstCoolmaxWV)
+            Case Else
+                strFluidVelocityNotice = "-"
+        End Select
+
+        bolChangedFlag = False
+    End Sub
+
+    ''' <summary>
+    ''' Nu / Pr^(1/3) of the Sieder–Tate in-tube correlation.
+    ''' </summary>
+    Private Function HTFactorG(ByVal reynolds As Double) As Double
+        Return 0.027 * reynolds ^ 0.8
+    End Function
+
+    ''' <summary>
+    ''' The coil is fully dry when the wet/dry boundary lies at or past the leaving air.
+    ''' </summary>
+    Private Sub CheckIfFullyDry()
+        bolFullyDry = dblAirEnthalpyBoun <= dblLeavingAirEnth
+    End Sub
+
+    ''' <summary>
+    ''' Leaving dry bulb of a wet section that takes air at boundaryDB and boundaryEnth down to
+    ''' dblLeavingAirEnth over wetArea: the air moves straight toward the saturated state of its
+    ''' effective surface, by the bypass factor of the air-side transfer units.
+    ''' </summary>
+    Private Function WetSectionLDB(ByVal boundaryDB As Double, ByVal boundaryEnth As Double, ByVal wetArea As Double) As Single
+        Dim bypass As Double = Math.Exp(-wetArea / (0.243 * dblRaW * sngAirMassFlow))
+        ' With no resistance to a reference, GetSurfaceTemp gives the saturation temperature of
+        ' the effective surface enthalpy.
+        Dim surfaceTemp As Double = GetSurfaceTemp(1000000000.0, 0, (dblLeavingAirEnth - bypass * boundaryEnth) / (1 - bypass))
+        Return CSng(surfaceTemp + bypass * (boundaryDB - surfaceTemp))
+    End Function
+
+    ''' <summary>
+    ''' The wet bulb at which Enthalpy gives H at dry bulb DB (secant iteration).
+    ''' </summary>
+    Private Function LeavingWetBulb(ByVal DB As Single, ByVal H As Double) As Single
+        Dim WB0 As Single = DB
+        Dim WB1 As Single = DB - 10
+        Dim F0 As Double = Enthalpy(sngBP, DB, WB0) - H
+        Dim F1 As Double = Enthalpy(sngBP, DB, WB1) - H
+        Do Until Math.Abs(F1) < 0.001 Or F1 = F0
+            Dim WB2 As Single = CSng(WB1 - F1 * (WB1 - WB0) / (F1 - F0))
+            WB0 = WB1 : F0 = F1 : WB1 = WB2
+            F1 = Enthalpy(sngBP, DB, WB1) - H
+        Loop
+        Return WB1
+    End Function
+
+End Class
