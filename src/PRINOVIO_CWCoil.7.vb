@@ -104,6 +104,12 @@ Partial Public Class PRINOVIO_CWCoil
                 dblOutFaceVelocity = fluidObject.FVStd
             End If
             strOutTubeSpacing = String.Format("{0}""", fluidObject.Sf) & " x " & String.Format("{0}""", Math.Round(CDbl(fluidObject.Sr), 3, MidpointRounding.AwayFromZero))
+            ' The connection the engine sized, as the nominal size SetupPRINOVIO maps to it (OD less 1/8).
+            Dim connParts() As String = Split(strOutSupplyConn)
+            If connParts.Length = 2 Then
+                sngConnectSize = CSng(Val(connParts(0)) + Val(Split(connParts(1), "/")(0)) / Val(Split(connParts(1), "/")(1)) - 0.125)
+            End If
+            intNumConnections = Math.Max(1, CInt(fluidObject.ConnectionNumber))
             isAHRI410Certified = fluidObject.IsAHRI410Certified
             isAHRICertified = fluidObject.IsAHRICertified
             validCircuitCount = intGoodCircuits

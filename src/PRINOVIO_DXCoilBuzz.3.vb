@@ -90,8 +90,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                     If allSensible Then
                         Exit Do
                     End If
-                    sngEWB -= 1
                 End If
+                sngEWB -= 1
             Loop While sngEWB > 45
             ' Zeroing intGoodCircuits makes the selection block below do nothing.
             If Not allSensible Then
@@ -185,13 +185,13 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                 End If
             Next
             If Not ratioFound Then
-                sngCircuitRatio = sngSerp(intGoodCircuits, 1)
+                sngCircuitRatio = sngSerp(intGoodCircuits - 1, 1)
                 sngDesiredCircuitRatio = sngCircuitRatio
-                intNumberOfCircuits = CShort(sngSerp(intGoodCircuits, 3))
-                sngTubesidePD = sngSerp(intGoodCircuits, 6)
-                dblOutFluidPD = sngSerp(intGoodCircuits, 6)
-                sngCalcTotalQt = sngSerp(intGoodCircuits, 5) * intNumberOfBanks
-                sngCalcTotalQs = sngSerp(intGoodCircuits, 8) * intNumberOfBanks
+                intNumberOfCircuits = CShort(sngSerp(intGoodCircuits - 1, 3))
+                sngTubesidePD = sngSerp(intGoodCircuits - 1, 6)
+                dblOutFluidPD = sngSerp(intGoodCircuits - 1, 6)
+                sngCalcTotalQt = sngSerp(intGoodCircuits - 1, 5) * intNumberOfBanks
+                sngCalcTotalQs = sngSerp(intGoodCircuits - 1, 8) * intNumberOfBanks
             End If
             bolChangedFlag = True
             selIndex = intNumberOfCircuits
