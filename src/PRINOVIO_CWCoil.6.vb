@@ -53,6 +53,13 @@ Partial Public Class PRINOVIO_CWCoil
             If trialArea(sngQt) < dblCoilSurface Then sngQtLow = sngQt Else sngQtHigh = sngQt
         Loop
         sngQt = sngQtLow
+        If sngQt <= 0 Then
+            ' The coil can give no capacity (fluid no colder than the air): the air leaves as it entered.
+            sngCalcQt = 0 : sngCalcTotalQt = 0 : sngCalcQs = 0 : sngCalcTotalQs = 0
+            sngCalcLDB = sngEDB : sngCalcLWB = sngEWB
+            bolChangedFlag = False
+            Exit Sub
+        End If
         trialArea(sngQt)
         WriteToDebugLog("GetCapacity() - Qt per bank = " & sngQt & " Btu/h, GPM = " & sngGPM, False)
 

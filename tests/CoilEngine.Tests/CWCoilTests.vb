@@ -63,6 +63,11 @@ Public Class CWCoilTests
 
         Assert.Equal(coil.GetQT(), coil.GetQs(), 0)
         Assert.InRange(coil.GetLDB(), 45, 80)
+
+        Dim warmFluid As PRINOVIO_CWCoil = NewCWCoil()
+        warmFluid.EWT = 85
+        Assert.Equal(0, warmFluid.GetQT())
+        Assert.Equal(80, warmFluid.GetLDB())
     End Sub
 
     <Fact>
