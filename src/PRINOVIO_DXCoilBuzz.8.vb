@@ -58,7 +58,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
         dblLeavingAirEnth = dblEnteringAirEnth - dblQt / sngAirMassFlow
         If dblWetArea > 0 Then
-            sngCalcLDB = WetSectionLDB(dblBoundaryDB, dblBoundaryEnth, dblWetArea)
+            sngCalcLDB = WetSectionLDB(Function(h) GetSurfaceTemp(1000000000.0, 0, h), dblBoundaryDB, dblBoundaryEnth, dblLeavingAirEnth, dblWetArea / (0.243 * dblRaW * sngAirMassFlow))
             finSurfaceTemp = dblSurfaceTemp
         Else
             sngCalcLDB = sngEDB - dblQt / (0.243 * sngAirMassFlow)
@@ -68,7 +68,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         sngCalcTotalQt = sngCalcQt * intNumberOfBanks
         sngCalcQs = Math.Min(sngCalcQt, 0.243 * sngAirMassFlow * (sngEDB - sngCalcLDB))
         sngCalcTotalQs = sngCalcQs * intNumberOfBanks
-        sngCalcLWB = LeavingWetBulb(sngCalcLDB, dblLeavingAirEnth)
+        sngCalcLWB = LeavingWetBulb(Function(DB, WB) Enthalpy(sngBP, DB, WB), sngCalcLDB, dblLeavingAirEnth)
         sngAirsidePD = AirPDrop.GetPD(sngStdFaceVelocity, intRows, intFPI, strTubeDia, dblWetArea > 0)
         If bolEnableDebug Then WriteLine(intDebugFileNum, "GetCapacity- sngCalcQt", String.Format("{0:0}", sngCalcQt))
 
@@ -87,34 +87,5 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             If sngSerp(i, 3) > 0 AndAlso sngSerp(i, 3) <= clsPhysConfig.PhysicalCircuit(1, 3) Then intGoodCircuits += 1
         Next
     End Sub
-
-    ''' <summary>
-    ''' Leaving dry bulb of a wet section that takes air at boundaryDB and boundaryEnth down to
-    ''' dblLeavingAirEnth over wetArea: the air moves straight toward the saturated state of its
-    ''' effective surface, by the bypass factor of the air-side transfer units.
-    ''' </summary>
-    Private Function WetSectionLDB(ByVal boundaryDB As Double, ByVal boundaryEnth As Double, ByVal wetArea As Double) As Single
-        Dim bypass As Double = Math.Exp(-wetArea / (0.243 * dblRaW * sngAirMassFlow))
-        ' With no resistance to a reference, GetSurfaceTemp gives the saturation temperature of
-        ' the effective surface enthalpy.
-        Dim surfaceTemp As Double = GetSurfaceTemp(1000000000.0, 0, (dblLeavingAirEnth - bypass * boundaryEnth) / (1 - bypass))
-        Return CSng(surfaceTemp + bypass * (boundaryDB - surfaceTemp))
-    End Function
-
-    ''' <summary>
-    ''' The wet bulb at which Enthalpy gives H at dry bulb DB (secant iteration).
-    ''' </summary>
-    Private Function LeavingWetBulb(ByVal DB As Single, ByVal H As Double) As Single
-        Dim WB0 As Single = DB
-        Dim WB1 As Single = DB - 10
-        Dim F0 As Double = Enthalpy(sngBP, DB, WB0) - H
-        Dim F1 As Double = Enthalpy(sngBP, DB, WB1) - H
-        Do Until Math.Abs(F1) < 0.001 Or F1 = F0
-            Dim WB2 As Single = CSng(WB1 - F1 * (WB1 - WB0) / (F1 - F0))
-            WB0 = WB1 : F0 = F1 : WB1 = WB2
-            F1 = Enthalpy(sngBP, DB, WB1) - H
-        Loop
-        Return WB1
-    End Function
 
 End Class
