@@ -490,6 +490,7 @@ Partial Public Class PRINOVIO_CWCoil
                     End If
                 Next
 
+                Dim askedRows As Integer = intRows
                 intRows = fluidObject.OutRows(opRow)
                 intFPI = fluidObject.OutFPI(opRow)
                 If intRows <> 0 AndAlso intFPI <> 0 Then
@@ -499,8 +500,8 @@ Partial Public Class PRINOVIO_CWCoil
                     rowDoesDuty = True
                 Else
                     ' No usable pair, so ask for one more row and let the library scan FPI again.
-                    If (intRows < maxNumRow) Then
-                        NumRows = NumRows + 1
+                    If (askedRows < maxNumRow) Then
+                        NumRows = askedRows + 1
                         FPI = 0
                     Else
                         ' Past maxNumRow rows the search gives up, and the catch below turns this

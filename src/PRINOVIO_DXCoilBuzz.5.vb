@@ -260,6 +260,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
 
                 'Get the results from the PRINOVIO.
+                Dim askedRows As Integer = intRows
                 intRows = clsEvap.OutRows
                 intFPI = clsEvap.OutFPI
 
@@ -269,8 +270,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                     FPI = intFPI
                     WriteToDebugLog("CalculateTKSDXCoilSelection() - Row = " & intRows & "; FPI = " & intFPI, True)
                     validSelection = True
-                ElseIf intRows < maxRows Then
-                    NumRows = NumRows + 1
+                ElseIf askedRows < maxRows Then
+                    NumRows = askedRows + 1
                     FPI = 0
                 Else
                     Throw New Exception

@@ -96,9 +96,9 @@ Public MustInherit Class clsCoilBase
     ''' Rates rows × fpi of this face, over the given fraction of it, against an inside medium at
     ''' insideTemp (°F) with an inside resistance insideRes (h·ft²·°F/Btu, per ft² of external
     ''' surface). A finite insideCapacity (Btu/h·°F) is a fluid in counterflow; 0 is a refrigerant
-    ''' at constant temperature. Fills the air results of r.
+    ''' at constant temperature. Fills the air results of r, or with capacityOnly its Qt alone.
     ''' </summary>
-    Protected Sub RateAir(ByVal r As Result, ByVal faceFraction As Double, ByVal insideTemp As Double, ByVal insideRes As Double, ByVal insideCapacity As Double)
+    Protected Sub RateAir(ByVal r As Result, ByVal faceFraction As Double, ByVal insideTemp As Double, ByVal insideRes As Double, ByVal insideCapacity As Double, Optional ByVal capacityOnly As Boolean = False)
         Dim airMass As Double = dblAirMass * faceFraction
         Dim faceArea As Double = FinHeight * FinLength / 144 * faceFraction
         ' both faces of the fins plus the bare tube, per ft² of face per row
@@ -112,6 +112,7 @@ Public MustInherit Class clsCoilBase
         Dim leavingEnth As Double
 
         r.Qt = Math.Max(qDry, qWet)
+        If capacityOnly Then Return
         leavingEnth = dblEnterEnth - r.Qt / airMass
         If qDry >= qWet Then
             r.LDB = EDB - r.Qt / (0.243 * airMass)

@@ -148,18 +148,18 @@ Public Class clsEvap
         Dim circuitLength As Double = intTubesInRow * rows * faceFraction / circuits * FinLength / 12
         Dim surfaceRatio As Double = (2 * fpi * Sr + Math.PI * TubeOD / 8.0 / Sf) / (Math.PI * dblTubeID / Sf)
         ' The flow of a capacity sets the film coefficient and the pressure drop, which set the
-        ' capacity the air gives; bisect for the capacity that gives itself.
-        Dim rateAt = Function(capacity As Double) As Double
+        ' capacity the air gives; bisect for the capacity that gives itself, then rate it whole.
+        Dim rateAt = Function(capacity As Double, capacityOnly As Boolean) As Double
                          Dim massFlux As Double = capacity / dblEnthalpyRise / circuits / boreArea
                          ' evaporating film Btu/(h·ft²·°F), rifled tubes 50 % more
                          Dim insideCoefficient As Double = 350 * (massFlux / 150000) ^ 0.8 * If(RifledTube, 1.5, 1)
                          ' twelve times the all-vapour Blasius drop, a typical two-phase multiplier; psi
                          Dim reynolds As Double = massFlux * dblTubeID / 12 / 0.029
                          r.PD = 12 * 0.3164 * reynolds ^ -0.25 * circuitLength / (dblTubeID / 12) * (massFlux / 3600) ^ 2 / (2 * dblVapourDensity) / 32.174 / 144
-                         RateAir(r, faceFraction, Trss + r.PD / dblPressureSlope / 2, surfaceRatio / insideCoefficient, 0)
+                         RateAir(r, faceFraction, Trss + r.PD / dblPressureSlope / 2, surfaceRatio / insideCoefficient, 0, capacityOnly)
                          Return r.Qt
                      End Function
-        rateAt(Bisect(Function(capacity) rateAt(capacity) < capacity, 1, dblAirMass * faceFraction * dblEnterEnth))
+        rateAt(Bisect(Function(capacity) rateAt(capacity, True) < capacity, 1, dblAirMass * faceFraction * dblEnterEnth), False)
 
         Dim refrigerantFlow As Double = r.Qt / dblEnthalpyRise
         ' three quarters of the inside volume vapour, the rest liquid

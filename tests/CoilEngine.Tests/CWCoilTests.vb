@@ -180,6 +180,19 @@ Public Class CWCoilTests
     End Sub
 
     <Fact>
+    Public Sub Selection_ADutyNoCoilMeetsEndsWithTheNotice()
+        Dim coil As PRINOVIO_CWCoil = NewCWCoil()
+        coil.NumRows = 0
+        coil.FPI = 0
+        coil.DesiredQs = 5000000
+        coil.Selection(DataPath)
+
+        Assert.True(coil.SelectionError)
+        Assert.True(coil.ConfigurationError)
+        Assert.StartsWith("There are no coil selections for your duty requirements", coil.SelectionNotice)
+    End Sub
+
+    <Fact>
     Public Sub Selection_WithoutADutyGivesTheNotice()
         Dim coil As PRINOVIO_CWCoil = NewCWCoil()
         coil.Selection(DataPath)
