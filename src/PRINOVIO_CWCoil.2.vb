@@ -80,7 +80,7 @@ Partial Public Class PRINOVIO_CWCoil
             coilPRINOVIO.ExecutionMode = "S"
             WriteToDebugLog("ExecutionMode = " & coilPRINOVIO.ExecutionMode, False)
 
-            coilPRINOVIO.TargetCapacity = sngDesiredQs * intNumberOfBanks
+            coilPRINOVIO.TargetCapacity = If(sngDesiredQt > 0, sngDesiredQt, sngDesiredQs) * intNumberOfBanks
             WriteToDebugLog("TargetCapacity = " & coilPRINOVIO.TargetCapacity, False)
 
             coilPRINOVIO.TargetLDB = sngDesiredLDB

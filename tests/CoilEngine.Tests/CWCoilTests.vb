@@ -180,6 +180,19 @@ Public Class CWCoilTests
     End Sub
 
     <Fact>
+    Public Sub Selection_OnATotalHeatAloneReachesIt()
+        Dim coil As PRINOVIO_CWCoil = NewCWCoil()
+        coil.NumRows = 0
+        coil.FPI = 0
+        coil.DesiredQt = 120000
+        coil.Selection(DataPath)
+
+        Assert.False(coil.SelectionError)
+        Assert.True(coil.NumRows > 1)
+        Assert.True(coil.OutQT >= 120000)
+    End Sub
+
+    <Fact>
     Public Sub Selection_ADutyNoCoilMeetsEndsWithTheNotice()
         Dim coil As PRINOVIO_CWCoil = NewCWCoil()
         coil.NumRows = 0
