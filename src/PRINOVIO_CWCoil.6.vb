@@ -17,12 +17,11 @@ Partial Public Class PRINOVIO_CWCoil
         CalculateConstantStuff()
         If bolConfigurationError Then Exit Sub
 
-        ' A rating or selection sets the circuits; otherwise a full circuit (ratio 1) has one
-        ' circuit per tube in a row.
-        If intNumberOfCircuits <= 0 Then
-            intNumberOfCircuits = CShort(clsPhysConfig.TubesInRow * sngCircuitRatio)
-            CalculateConstantStuff()
-        End If
+        ' The circuits are the tube sheet's for the circuit ratio (rows / tubes per circuit) that a
+        ' caller, rating or selection set; without one, a full circuit (ratio 1) has one circuit
+        ' per tube in a row.
+        intNumberOfCircuits = CShort(clsPhysConfig.TubesInRow * intRows \ Math.Max(1, CInt(intRows / If(sngCircuitRatio > 0, sngCircuitRatio, 1))))
+        CalculateConstantStuff()
 
         dblCoilSurface = clsPhysConfig.A0OverAfNr * sngFaceArea * intRows
 

@@ -114,7 +114,8 @@ Partial Public Class PRINOVIO_CWCoil
             isAHRICertified = fluidObject.IsAHRICertified
             validCircuitCount = intGoodCircuits
 
-            ' The getters rerun the own engine on the engine's circuiting, or on the desired ratio's.
+            ' The own engine rates the engine's circuiting, or the desired ratio's, for the getters
+            ' and the AHRI check.
             intNumberOfCircuits = fluidObject.OutNCirc(1)
             For i = 1 To intGoodCircuits
                 If (sngDesiredCircuitRatio > 0 AndAlso sngSerp(i, 1) = sngDesiredCircuitRatio) OrElse _
@@ -126,7 +127,8 @@ Partial Public Class PRINOVIO_CWCoil
                 End If
             Next
             If sngGPM <= 0 Then sngGPM = CSng(dblOutGPM * intNumberOfBanks)
-            bolChangedFlag = True
+            SetSCFM()
+            GetCapacity()
             WriteToDebugLog("PRINOVIO_CWCOIL:Rating() - QT = " & dblOutQT & "; circuits = " & intNumberOfCircuits, True)
 
         Catch exp As Exception

@@ -97,6 +97,20 @@ Public Class CWCoilTests
     End Sub
 
     <Fact>
+    Public Sub OwnEngine_CircuitsFollowTheCircuitRatio()
+        Dim coil As PRINOVIO_CWCoil = NewCWCoil()
+        coil.CircuitRatio = 0
+        Dim fullCircuitVelocity As Single = coil.GetLeavingLiquidVelocity()
+
+        ' without a ratio, a full circuit: one circuit per tube in a row
+        Assert.InRange(fullCircuitVelocity, 3, 5)
+        Assert.InRange(coil.GetFluidPD(), 1, 20)
+        coil.CircuitRatio = 0.5
+        ' 19 circuits become 76 tubes \ 8 a circuit = 9
+        Assert.Equal(19 / 9 * fullCircuitVelocity, coil.GetLeavingLiquidVelocity(), 2)
+    End Sub
+
+    <Fact>
     Public Sub OwnEngine_LowFlowGivesTheLowVelocityNotice()
         Dim coil As PRINOVIO_CWCoil = NewCWCoil()
         coil.GPM = 3
@@ -230,7 +244,6 @@ Public Class CWCoilTests
     Public Sub AhriCheck_CertifiesARatedCoilInsideEveryLimit()
         Dim coil As PRINOVIO_CWCoil = NewCWCoil()
         coil.Rating(DataPath)
-        coil.GetQT()
 
         Assert.Equal(AhriCertificationLevel.Certified, coil.GetARICert())
         Assert.Equal("-", coil.GetARIErrorMessage())
