@@ -24,7 +24,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         Do
             dblLastQt = dblQt
             dblLeavingAirEnth = dblEnteringAirEnth - dblQt / sngAirMassFlow
-            dblRefrate = dblQt / (dblSuctionEnthalpy - dblLiquidEnthalpy) / 60 / intNumberOfCircuits
+            dblRefrate = dblQt / (dblSuctionEnthalpy - dblLiquidEnthalpy) / intNumberOfCircuits
             ' tube side and fin metal, referred to the external surface
             dblInnerRes = GetTubesideThermalRes() + dblRmD
 

@@ -76,7 +76,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 	Private dblSuctionEnthalpySH As Double
 	Private dblSatPressEntering As Double
 	Private dblSatPressLvg As Double
-	Private dblRefrate As Double 'refrigerant flow rate (lb/min)
+	Private dblRefrate As Double 'refrigerant flow rate of one circuit (lb/h)
 	Private sngEnteringRefTemp As Single
 	Private sngBPHG As Single
 	Private sngBP As Single
@@ -442,7 +442,7 @@ errHandler:
 		Dim dblTubesideCoef As Double
 
 		' Each clamp value equals the curve at its bound, so the coefficient has no jump. For R-22
-		' 3/8: 375*0.16 - 25*0.16^2 = 59.36 at 16 lb/min, and 375*2 - 25*4 = 650 at 200. Option
+		' 3/8: 375*0.16 - 25*0.16^2 = 59.36 at 16 lb/h, and 375*2 - 25*4 = 650 at 200. Option
 		' Compare Text makes these matches case-insensitive.
 		Select Case strRefrigType
 

@@ -230,6 +230,18 @@ Public Class DXCoilTests
     End Sub
 
     <Fact>
+    Public Sub OwnEngine_FewerCircuitsCarryMoreFlowEachAndRateHigher()
+        Dim table As Single(,) = RatedDXCoil().CircuitingInfo
+        Dim fewer As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c) c.DesiredCircuitRatio = table(0, 1))
+        Dim more As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c) c.DesiredCircuitRatio = table(1, 1))
+        fewer.GetLDB()
+        more.GetLDB()
+
+        Assert.True(fewer.NumberOfCircuits < more.NumberOfCircuits)
+        Assert.True(fewer.GetQT() > more.GetQT())
+    End Sub
+
+    <Fact>
     Public Sub OwnEngine_FollowsRowsDryAirAndRefrigerant()
         Dim fourRows As PRINOVIO_DXCoilBuzz = RatedDXCoil()
         fourRows.GetLDB()
