@@ -11,8 +11,8 @@ Partial Public Class PRINOVIO_CWCoil
     ''' </summary>
     Public Sub SetupPRINOVIO(ByRef coilPRINOVIO As Object, ByVal isRatingMode As Boolean, Optional ByVal prinovioDataPath As String = "", Optional ByVal isDataPathRelative As Boolean = False, Optional ByVal doExcludeRefprop As Boolean = False)
 
-        ' An empty path falls back to the application base directory.
-        If Not String.IsNullOrEmpty(prinovioDataPath) Then
+        ' An empty or relative path is taken from the application base directory.
+        If Not String.IsNullOrEmpty(prinovioDataPath) AndAlso Not isDataPathRelative Then
             coilPRINOVIO.DataFilePath = prinovioDataPath
         Else
             coilPRINOVIO.DataFilePath = System.AppDomain.CurrentDomain.BaseDirectory & prinovioDataPath
@@ -126,7 +126,7 @@ Partial Public Class PRINOVIO_CWCoil
         If sngDesiredMaxPD = 0 Then
             coilPRINOVIO.MaxFluidPD = 60
         Else
-            coilPRINOVIO.MaxFluidPD = sngDesiredPD
+            coilPRINOVIO.MaxFluidPD = sngDesiredMaxPD
         End If
 
         WriteToDebugLog("MaxFluidPD = " & coilPRINOVIO.MaxFluidPD, False)

@@ -541,9 +541,9 @@ Partial Public Class PRINOVIO_CWCoil
             SCFMused = sngCFM
         End If
 
-        ' With a requested maximum, the limit gets 5% headroom: 10 becomes about 10.53. A
-        ' tube-side drop of zero or less uses 23.
-        If Me.sngTubesidePD <= 0 Then
+        ' With a requested maximum, the limit gets 5% headroom: 10 becomes about 10.53. No
+        ' requested maximum (zero or less) uses 23.
+        If Me.sngDesiredMaxPD <= 0 Then
             desiredMaxPD = 23
         Else
             desiredMaxPD = Me.sngDesiredMaxPD * 1 / 0.95

@@ -71,7 +71,7 @@ Partial Public Class PRINOVIO_CWCoil
                 Case 50 To 59
                     dewTemp = GlycolProp.LI(intGlycolPercentage, -36, -70)
                 Case 60
-                    dewTemp = -55
+                    dewTemp = -70
             End Select
         Else
             ' Any other glycol type, or none set, skips the check and adds no error.

@@ -184,9 +184,11 @@ Public Class CWCoilTests
         coil.FPI = 0
         coil.DesiredQs = 90000
         coil.DesiredLDB = 58
+        coil.DesiredMaxPD = 6
         coil.Selection(DataPath)
 
         Assert.False(coil.SelectionError)
+        Assert.True(coil.OutFluidPD <= 6)
         Assert.InRange(coil.NumRows, 1, 12)
         Assert.Equal(CInt(coil.NumRows), coil.OutRows)
         Assert.Equal(CInt(coil.FPI), coil.OutFPI)
