@@ -87,10 +87,11 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             Dim prinovioObj As Object = Activator.CreateInstance(prinovioCoil)
             WriteToDebugLog("CalculateTKSDXCoilRating() - PRINOVIO_Coil.dll instance created.", False)
 
+            ' Every call stores its circuitings from row 0, so their count starts again at 0.
+            intGoodCircuits = 0
             ' The first call resets shared results. A ReDim without Preserve discards old entries
             ' and zero-fills both tables.
             If (intDXCalcCount = 1) Then
-                intGoodCircuits = 0
                 ReDim sngSerp(20, 12)
                 ReDim sngPhySerp(20, 12)
                 intPRINOVIOErrorCode = 0
@@ -145,8 +146,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
                 ' Circuit ID
                 WriteToDebugLog("CalculateTKSDXCoilRating() [" & circuitNum & "] - Setting PRINOVIO input parameters.", False)
-                ' This is reassigned on every pass. The selection branches set it again for the
-                ' chosen circuiting.
+                ' This is reassigned on every pass for the setup. After the loop it is set back to
+                ' the chosen circuiting.
                 intNumberOfCircuits = circuitNum
 
                 ' Reinitialize the PRINOVIO object.
@@ -276,10 +277,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
                         '****START IF THE CIRCUIT RATIO DOES NOT EXCEED DESIRED MAX OR MIN****
                         If (sngCircuitRating <= 2 AndAlso sngCircuitRating > 0) Then
+                            ' The suction size is kept only with the circuiting selected below.
                             Dim tempVar As String = prinovioObj.OutConnSize
-                            ' This is set for every circuiting that passes the ratio test, not
-                            ' only the selected one.
-                            strSuctionSize = prinovioObj.OutConnSize
                             WriteToDebugLog("CalculateTKSDXCoilRating() [" & circuitNum & "] - PRINOVIO OutConnSize() [" & prinovioObj.OutConnSize & "]", False)
 
                             If intDXCalcCount >= 2 Then
@@ -442,6 +441,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                                 sngCalcTotalQs = outQS * intNumberOfBanks
                                                 sngActFaceVelocity = dblOutFaceVelocity
                                                 sngCircuitRatio = sngCircuitRating
+                                                strSuctionSize = tempVar
                                                 maxValidCircuit = circuitNum
                                                 maxTotalCapacity = outQT
                                             End If
@@ -455,8 +455,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                             intOutFPI = Convert.ToInt16(prinovioObj.OutFPI)
                                             dblOutQT = outQT
                                             dblOutQS = outQS
-                                            dblOutLDB = prinovioObj.OutLDB
-                                            dblOutLWB = prinovioObj.OutLWB
+                                            dblOutLDB = outLDB
+                                            dblOutLWB = outLWB
                                             dblOutFluidPD = outDelPrCoil
                                             dblOutAPD = prinovioObj.OutAPD
                                             dblOutRefrigerantVelocity = prinovioObj.OutSuctLineVelocity
@@ -491,6 +491,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                             sngActFaceVelocity = dblOutFaceVelocity
                                             sngDesiredCircuitRatio = sngCircuitRating
                                             sngCircuitRatio = sngCircuitRating
+                                            strSuctionSize = tempVar
                                             maxValidCircuit = circuitNum
                                         End If
                                     Else
@@ -510,14 +511,16 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                             sngSerp(0, 10) = sngPhySerp(serpentineCount, 10)
                                             sngSerp(0, 11) = sngPhySerp(serpentineCount, 11)
 
+                                            isAHRI410Certified = prinovioObj.IsAHRI410Certified
+                                            isAHRICertified = prinovioObj.IsAHRICertified
                                             dblOutSCFM = outSCFM
                                             dblOutACFM = prinovioObj.OutACFM
                                             intOutRows = prinovioObj.OutRows
                                             intOutFPI = Convert.ToInt16(prinovioObj.OutFPI)
                                             dblOutQT = outQT
                                             dblOutQS = outQS
-                                            dblOutLDB = prinovioObj.OutLDB
-                                            dblOutLWB = prinovioObj.OutLWB
+                                            dblOutLDB = outLDB
+                                            dblOutLWB = outLWB
                                             dblOutFluidPD = outDelPrCoil
                                             dblOutAPD = prinovioObj.OutAPD
                                             dblOutRefrigerantVelocity = prinovioObj.OutSuctLineVelocity
@@ -550,6 +553,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                             sngActFaceVelocity = dblOutFaceVelocity
                                             sngDesiredCircuitRatio = sngCircuitRating
                                             sngCircuitRatio = sngCircuitRating
+                                            strSuctionSize = tempVar
                                             maxValidCircuit = circuitNum
                                             maxTotalCapacity = outQT
                                         Else
@@ -582,6 +586,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             '------------------------------------------------------------------------------------------------------------------------------------
             '                                                       ****END OF CIRCUITING LOOP****
             '------------------------------------------------------------------------------------------------------------------------------------
+            ' Callers get the circuits of the circuiting kept, not of the last one tried.
+            If maxValidCircuit > 0 Then intNumberOfCircuits = maxValidCircuit
 
             WriteToDebugLog("CalculateTKSDXCoilRating() - END PRINOVIO DX coil rating calculation.", True)
         Catch ex As Exception

@@ -74,7 +74,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                         sngCircuitRatio = sngSerp(i, 1)
                         intNumberOfCircuits = CShort(sngSerp(i, 3))
                         bolChangedFlag = True
-                        dblOutFluidPD = sngSerp(selIndex, 6)
+                        dblOutFluidPD = sngSerp(i, 6)
                         ' sngSerp rows are per bank. Column 5 is total capacity and column 8 is
                         ' sensible capacity, so both are scaled by the bank count.
                         sngCalcTotalQt = sngSerp(i, 5) * intNumberOfBanks

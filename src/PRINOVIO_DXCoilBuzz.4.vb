@@ -20,14 +20,13 @@ Partial Public Class PRINOVIO_DXCoilBuzz
     ''' <remarks>The intention for this is to reduce the writing of redundant code</remarks>
     Public Sub SetupPRINOVIO(ByRef coilPRINOVIO As Object, ByVal isRatingMode As Boolean, Optional ByVal prinovioDataPath As String = "", Optional ByVal isDataPathRelative As Boolean = False, Optional ByVal doExcludeRefprop As Boolean = False)
 
-        ' Use the application folder if no file path was specified
-        If Not String.IsNullOrEmpty(prinovioDataPath) Then
+        ' Use the application folder if no file path was specified, or under it for a relative one
+        If Not String.IsNullOrEmpty(prinovioDataPath) AndAlso Not isDataPathRelative Then
             ' coilPRINOVIO is late-bound under Option Strict Off, so a misspelled property here fails
             ' only at run time.
             coilPRINOVIO.DataFilePath = prinovioDataPath
         Else
-            ' This branch runs only when the path is empty, so the result is the application base
-            ' directory.
+            ' An empty path gives the application base directory itself.
             coilPRINOVIO.DataFilePath = AppDomain.CurrentDomain.BaseDirectory & prinovioDataPath
         End If
         WriteToDebugLog("DataFilePath = " & coilPRINOVIO.DataFilePath, False)

@@ -133,39 +133,41 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                 strDXCircuitSplit(4) = ""
 
             Case "INTERTWINE/FACE SPLIT (25/25/25/25)"
-                ' The first two slots take the rounded-up share and the last two the rounded-down
-                ' share. Example: 10 circuits gives I03, I03, I02, I02.
+                ' Slot k takes the rounded-up share of (circuits - k + 1), so the shares add up to the
+                ' circuits, larger first. Example: 10 circuits gives I03, I03, I02, I02 and 9 gives
+                ' I03, I02, I02, I02.
                 If Math.Ceiling(NumberOfCircuits / 4) < 10 Then
                     strDXCircuitSplit(1) = "I0" & Math.Ceiling(NumberOfCircuits / 4)
-                    strDXCircuitSplit(2) = "I0" & Math.Ceiling(NumberOfCircuits / 4)
-                    strDXCircuitSplit(3) = "I0" & Math.Floor(NumberOfCircuits / 4)
+                    strDXCircuitSplit(2) = "I0" & Math.Ceiling((NumberOfCircuits - 1) / 4)
+                    strDXCircuitSplit(3) = "I0" & Math.Ceiling((NumberOfCircuits - 2) / 4)
                     strDXCircuitSplit(4) = "I0" & Math.Floor(NumberOfCircuits / 4)
                 ElseIf Math.Floor(NumberOfCircuits / 4) < 10 Then
                     strDXCircuitSplit(1) = "I" & Math.Ceiling(NumberOfCircuits / 4)
-                    strDXCircuitSplit(2) = "I" & Math.Ceiling(NumberOfCircuits / 4)
-                    strDXCircuitSplit(3) = "I0" & Math.Floor(NumberOfCircuits / 4)
+                    strDXCircuitSplit(2) = "I" & Format(Math.Ceiling((NumberOfCircuits - 1) / 4), "00")
+                    strDXCircuitSplit(3) = "I" & Format(Math.Ceiling((NumberOfCircuits - 2) / 4), "00")
                     strDXCircuitSplit(4) = "I0" & Math.Floor(NumberOfCircuits / 4)
                 Else
                     strDXCircuitSplit(1) = "I" & Math.Ceiling(NumberOfCircuits / 4)
-                    strDXCircuitSplit(2) = "I" & Math.Ceiling(NumberOfCircuits / 4)
-                    strDXCircuitSplit(3) = "I" & Math.Floor(NumberOfCircuits / 4)
+                    strDXCircuitSplit(2) = "I" & Math.Ceiling((NumberOfCircuits - 1) / 4)
+                    strDXCircuitSplit(3) = "I" & Math.Ceiling((NumberOfCircuits - 2) / 4)
                     strDXCircuitSplit(4) = "I" & Math.Floor(NumberOfCircuits / 4)
                 End If
 
 
             Case "INTERTWINE SPLIT (33/33/33)"
-                ' Example: 8 circuits gives I03, I03, I02.
+                ' Slot 2 takes the rounded-up share of (circuits - 1), so the shares add up to the
+                ' circuits. Example: 8 circuits gives I03, I03, I02 and 7 gives I03, I02, I02.
                 If Math.Ceiling(NumberOfCircuits / 3) < 10 Then
                     strDXCircuitSplit(1) = "I0" & Math.Ceiling(NumberOfCircuits / 3)
-                    strDXCircuitSplit(2) = "I0" & Math.Ceiling(NumberOfCircuits / 3)
+                    strDXCircuitSplit(2) = "I0" & Math.Ceiling((NumberOfCircuits - 1) / 3)
                     strDXCircuitSplit(3) = "I0" & Math.Floor(NumberOfCircuits / 3)
                 ElseIf Math.Floor(NumberOfCircuits / 3) < 10 Then
                     strDXCircuitSplit(1) = "I" & Math.Ceiling(NumberOfCircuits / 3)
-                    strDXCircuitSplit(2) = "I" & Math.Ceiling(NumberOfCircuits / 3)
+                    strDXCircuitSplit(2) = "I" & Format(Math.Ceiling((NumberOfCircuits - 1) / 3), "00")
                     strDXCircuitSplit(3) = "I0" & Math.Floor(NumberOfCircuits / 3)
                 Else
                     strDXCircuitSplit(1) = "I" & Math.Ceiling(NumberOfCircuits / 3)
-                    strDXCircuitSplit(2) = "I" & Math.Ceiling(NumberOfCircuits / 3)
+                    strDXCircuitSplit(2) = "I" & Math.Ceiling((NumberOfCircuits - 1) / 3)
                     strDXCircuitSplit(3) = "I" & Math.Floor(NumberOfCircuits / 3)
                 End If
                 strDXCircuitSplit(4) = ""

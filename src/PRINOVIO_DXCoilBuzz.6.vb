@@ -180,6 +180,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                 ' Each percent is rounded on its own, so the four can total other than 100: 31
                 ' circuits give 26+26+26+23 = 101.
                 Call SetIntertwineSplit(intIndexer, intCircuits4(intIndexer), CShort((intCircuits4(intIndexer) / intCir) * 100))
+                If strCircuitSplitError <> "" Then Exit Sub
 
                 sngDXRefCharge(intIndexer) = intCircuits4(intIndexer) * sngCoilRefCharge
 
@@ -335,6 +336,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
             For intIndexer = 1 To 3
                 Call SetIntertwineSplit(intIndexer, intCircuits3(intIndexer), CShort((intCircuits3(intIndexer) / intCir) * 100))
+                If strCircuitSplitError <> "" Then Exit Sub
 
                 sngDXRefCharge(intIndexer) = intCircuits3(intIndexer) * sngCoilRefCharge
             Next intIndexer
@@ -454,6 +456,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         strARIError = "("
         ValidARIRange = CType(-1, AhriCertificationLevel)
 
+        CheckFHFL()
         CheckFaceVelocity()
         CheckEDB()              ' DRY BULB
         CheckEWB()              ' WET BULB

@@ -27,6 +27,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             dblRefrate = dblQt / (dblSuctionEnthalpy - dblLiquidEnthalpy) / intNumberOfCircuits
             ' tube side and fin metal, referred to the external surface
             dblInnerRes = GetTubesideThermalRes() + dblRmD
+            If bolConfigurationError Then Exit Sub
 
             ' The dry surface reaches the entering dew point once the air has cooled to dblBoundaryDB.
             dblBoundaryDB = sngSatSuctionTemp + (sngEnteringAirDewPointTemp - sngSatSuctionTemp) * (dblRaD + dblInnerRes) / dblInnerRes

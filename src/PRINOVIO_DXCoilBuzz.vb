@@ -520,6 +520,12 @@ errHandler:
 
 		End Select
 
+		' A refrigerant or tube with no curve here leaves no coefficient, so the coil cannot be rated.
+		If dblTubesideCoef = 0 Then
+			bolConfigurationError = True
+			strConfigurationErrorDescription = "No tube-side coefficient for " & strRefrigType & " in " & strTubeDia & " tubes."
+		End If
+
 		' Rifling scales the already-clamped value, so rifled 3/8 R-22 tops out at 650 * 1.55 =
 		' 1007.5.
 		If strTubeEnhancement = "RIFLED" Then
@@ -661,9 +667,11 @@ errHandler:
 		Exit Sub
 
 
-' On any error the method returns silently. Fields keep whatever this call or earlier calls set,
-' and no error flag changes.
+' On any error the method sets the configuration error with the error's description. Fields keep
+' whatever this call or earlier calls set.
 errHandler:
+		bolConfigurationError = True
+		strConfigurationErrorDescription = Err.Description
 
 	End Sub
 End Class

@@ -23,6 +23,7 @@ Public Class DXCoilTests
         Assert.Equal(200, coil.OutFaceVelocity, 0)
         Assert.Equal(1600, coil.OutSCFM, 0)
         Assert.Equal(4, coil.OutRows)
+        Assert.Equal("1 1/8", coil.SuctionSize)
         Assert.Equal("1.25"" x 1.083""", coil.TubeSpacing)
         Assert.Equal("4DX - " & CInt(4 / coil.CircuitRatio) & " - 24 x 48 x 4 - 12 AL", coil.ModelNumber)
     End Sub
@@ -96,12 +97,21 @@ Public Class DXCoilTests
         Assert.StartsWith("I0", coil.DXCircuitSplit(2))
         Assert.Equal("", coil.DXCircuitSplit(3))
 
+        ' the splits of the kept 7 circuits add up to 7, so they rate as the whole coil did
         coil.CircuitingType = "Intertwine Split (33/33/33)"
         coil.intDXCalcCount = 3
         coil.Rating(DataPath)
         Assert.False(coil.ConfigurationError)
-        Assert.InRange(coil.OutQT, 0.9 * firstPass, 1.1 * firstPass)
+        Assert.InRange(coil.OutQT, 0.999 * firstPass, 1.001 * firstPass)
         Assert.StartsWith("I0", coil.DXCircuitSplit(3))
+
+        ' a pass counts only the circuitings it rates (7 and 8 here), and keeps the 7
+        coil.CircuitingType = "Intertwine/Face Split (25/25/25/25)"
+        coil.intDXCalcCount = 2
+        coil.Rating(DataPath)
+        Assert.Equal(2, coil.GoodCircuits)
+        Assert.Equal(7, coil.NumberOfCircuits)
+        Assert.InRange(coil.OutQT, 0.999 * firstPass, 1.001 * firstPass)
     End Sub
 
     <Fact>
@@ -202,11 +212,19 @@ Public Class DXCoilTests
                                                           c.CFM = 800
                                                       End Sub)
         Assert.Equal(4, coil.NumberOfCircuits)
+        Dim five As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c)
+                                                          c.FinH = 18
+                                                          c.CFM = 1000
+                                                      End Sub)
+        Assert.Equal(5, five.NumberOfCircuits)
 
         Split(coil, 5, "Intertwine Split (33/33/33)")
+        Split(five, 5, "Intertwine Split (33/33/33)")
 
         Assert.StartsWith("Coil and duty requires a single circuit and single distributor feed tube.", coil.CircuitSplitError)
         Assert.Equal(0, coil.CircuitRatio)
+        ' 2, 1, 2: the middle path's error stands though the last path has two circuits
+        Assert.StartsWith("Coil and duty requires a single circuit", five.CircuitSplitError)
     End Sub
 
     <Fact>
@@ -250,11 +268,21 @@ Public Class DXCoilTests
         Dim dryAir As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c) c.EWB = 55)
         dryAir.GetLDB()
         Dim r22 As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c) c.RefrigType = "R-22")
+        Dim r32 As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c) c.RefrigType = "R-32")
+        r32.GetLDB()
+        Dim unknown As PRINOVIO_DXCoilBuzz = RatedDXCoil()
+        unknown.RefrigType = "R-999"
+        unknown.GetLDB()
 
         Assert.True(sixRows.GetQT() > fourRows.GetQT())
         Assert.Equal(dryAir.GetQT(), dryAir.GetQs(), 0)
         Assert.InRange(r22.GetLDB(), 45, 80)
         Assert.True(r22.GetQT() > 0)
+        ' no tube-side curve for R-32, and a fluid the property library does not know, are errors
+        Assert.True(r32.ConfigurationError)
+        Assert.Equal("No tube-side coefficient for R-32 in 1/2 tubes.", r32.ConfigurationErrorDescription)
+        Assert.True(unknown.ConfigurationError)
+        Assert.Contains("unknown fluid", unknown.ConfigurationErrorDescription)
     End Sub
 
     <Fact>
@@ -270,6 +298,14 @@ Public Class DXCoilTests
         coil.EDB = 80
         coil.RefrigType = "R-454B"
         Assert.Equal(AhriCertificationLevel.NotCertified, coil.GetARICert())
+
+        Dim limited As PRINOVIO_DXCoilBuzz = RatedDXCoil(Sub(c)
+                                                             c.FinH = 8
+                                                             c.CFM = 600
+                                                             c.ProgramLimits = True
+                                                         End Sub)
+        Assert.Equal(1, limited.GoodCircuits)
+        Assert.Equal(AhriCertificationLevel.Certified, limited.GetARICert())
         Assert.EndsWith(coil.RefrigTypeNotice, coil.GetARICertMessage())
         Assert.StartsWith("Coils marked for use with A2L refrigerants", coil.RefrigTypeNotice)
     End Sub
