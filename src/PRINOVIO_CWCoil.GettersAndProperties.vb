@@ -300,7 +300,7 @@ Partial Public Class PRINOVIO_CWCoil
     Public WriteOnly Property FinH() As Double
         Set(ByVal Value As Double)
             ' Stored as Single, so the value keeps about seven significant digits.
-            sngFinHeight = CType(Value, Single)
+            sngFinHeight = Value
             bolChangedFlag = True
         End Set
     End Property
@@ -310,7 +310,7 @@ Partial Public Class PRINOVIO_CWCoil
     ''' <value>Double</value>
     Public WriteOnly Property FinL() As Double
         Set(ByVal Value As Double)
-            sngFinLength = CType(Value, Single)
+            sngFinLength = Value
             bolChangedFlag = True
         End Set
     End Property
@@ -335,7 +335,7 @@ Partial Public Class PRINOVIO_CWCoil
             ' Converts inches of mercury to psia on the standard atmosphere ratio, 29.921 inHg =
             ' 14.696 psia. Example: 25 inHg gives 25 / 29.921 * 14.696, about 12.28 psia. sngBPHG
             ' keeps the value as entered.
-            sngBP = CType(sngBPHG / 29.921 * 14.696, Single)
+            sngBP = sngBPHG / 29.921 * 14.696
             bolChangedFlag = True
         End Set
     End Property
@@ -463,7 +463,7 @@ Partial Public Class PRINOVIO_CWCoil
     ''' <value>Double (Thickness)</value>
     Public WriteOnly Property FinThickness() As Double
         Set(ByVal Value As Double)
-            sngFinThickness = CType(Value, Single)
+            sngFinThickness = Value
             bolChangedFlag = True
         End Set
     End Property
@@ -772,43 +772,43 @@ Partial Public Class PRINOVIO_CWCoil
 
     Public ReadOnly Property OutACFM() As Double
         Get
-            OutACFM = CType(dblOutACFM, Double)
+            OutACFM = dblOutACFM
         End Get
     End Property
 
     Public ReadOnly Property OutAPD() As Double
         Get
-            OutAPD = CType(dblOutAPD, Double)
+            OutAPD = dblOutAPD
         End Get
     End Property
 
     Public ReadOnly Property OutTCollar() As Double
         Get
-            OutTCollar = CType(dlbOutTCollar, Double)
+            OutTCollar = dlbOutTCollar
         End Get
     End Property
 
     Public ReadOnly Property OutFaceVelocity() As Double
         Get
-            OutFaceVelocity = CType(dblOutFaceVelocity, Double)
+            OutFaceVelocity = dblOutFaceVelocity
         End Get
     End Property
 
     Public ReadOnly Property OutFluidPD() As Double
         Get
-            OutFluidPD = CType(dblOutFluidPD, Double)
+            OutFluidPD = dblOutFluidPD
         End Get
     End Property
 
     Public ReadOnly Property OutFluidVelocity() As Double
         Get
-            OutFluidVelocity = CType(dblOutFluidVelocity, Double)
+            OutFluidVelocity = dblOutFluidVelocity
         End Get
     End Property
 
     Public ReadOnly Property OutFluidVol() As Double
         Get
-            OutFluidVol = CType(dblOutFluidVol, Double)
+            OutFluidVol = dblOutFluidVol
         End Get
     End Property
 
@@ -820,37 +820,37 @@ Partial Public Class PRINOVIO_CWCoil
 
     Public ReadOnly Property OutGPM() As Double
         Get
-            OutGPM = CType(dblOutGPM, Double)
+            OutGPM = dblOutGPM
         End Get
     End Property
 
     Public ReadOnly Property OutLDB() As Double
         Get
-            OutLDB = CType(dblOutLDB, Double)
+            OutLDB = dblOutLDB
         End Get
     End Property
 
     Public ReadOnly Property OutLWB() As Double
         Get
-            OutLWB = CType(dblOutLWB, Double)
+            OutLWB = dblOutLWB
         End Get
     End Property
 
     Public ReadOnly Property OutLWT() As Double
         Get
-            OutLWT = CType(dblOutLWT, Double)
+            OutLWT = dblOutLWT
         End Get
     End Property
 
     Public ReadOnly Property OutQS() As Double
         Get
-            OutQS = CType(dblOutQS, Double)
+            OutQS = dblOutQS
         End Get
     End Property
 
     Public ReadOnly Property OutQT() As Double
         Get
-            OutQT = CType(dblOutQT, Double)
+            OutQT = dblOutQT
         End Get
     End Property
 
@@ -862,13 +862,13 @@ Partial Public Class PRINOVIO_CWCoil
 
     Public ReadOnly Property OutRows() As Integer
         Get
-            OutRows = CType(intOutRows, Integer)
+            OutRows = intOutRows
         End Get
     End Property
 
     Public ReadOnly Property OutSCFM() As Double
         Get
-            OutSCFM = CType(dblOutSCFM, Double)
+            OutSCFM = dblOutSCFM
         End Get
     End Property
 

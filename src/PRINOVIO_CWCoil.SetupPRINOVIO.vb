@@ -148,10 +148,10 @@ Partial Public Class PRINOVIO_CWCoil
                 coilPRINOVIO.FFInside = ffi
             Case "Ethylene"
                 coilPRINOVIO.FluidType = 1
-                coilPRINOVIO.FFInside = CDbl(0)
+                coilPRINOVIO.FFInside = 0
             Case "Propylene"
                 coilPRINOVIO.FluidType = 2
-                coilPRINOVIO.FFInside = CDbl(0)
+                coilPRINOVIO.FFInside = 0
         End Select
 
         WriteToDebugLog("FluidType = " & coilPRINOVIO.FluidType, False)
@@ -242,7 +242,7 @@ Partial Public Class PRINOVIO_CWCoil
 
         ' Single 0.016 widens to about 0.0160000008 as a Double, and rounding brings it back to
         ' 0.016.
-        coilPRINOVIO.TubeThickness = Math.Round(Convert.ToDouble(sngTubeWallThickness), 5)
+        coilPRINOVIO.TubeThickness = Math.Round(sngTubeWallThickness, 5)
         WriteToDebugLog("TubeThickness = " & coilPRINOVIO.TubeThickness, False)
 
         coilPRINOVIO.TubeMatl = "CU"

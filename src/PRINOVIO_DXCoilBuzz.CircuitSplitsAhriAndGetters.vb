@@ -712,7 +712,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetARICert() As AhriCertificationLevel
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             ' Output mode truncates the file, so each getter call replaces the previous debug
             ' output.
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
@@ -735,7 +735,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetQT() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 
@@ -750,7 +750,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetQs() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 
@@ -763,7 +763,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetLWB() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 
@@ -783,7 +783,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetLDB() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 
@@ -801,7 +801,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetSCFM() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 
@@ -820,7 +820,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetFV() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 
@@ -838,7 +838,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
     Public Function GetAirPD() As Single
         If bolEnableDebug Then
-            intDebugFileNum = CType(FreeFile(), Short)
+            intDebugFileNum = FreeFile()
             FileOpen(intDebugFileNum, My.Application.Info.DirectoryPath & "\EvapDebug_CIR" & Trim(CStr(intNumberOfCircuits)) & ".txt", OpenMode.Output)
         End If
 

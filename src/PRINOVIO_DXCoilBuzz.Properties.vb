@@ -160,9 +160,9 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             sngBPHG = Value
             ' Converts barometric pressure from inches of mercury to psia by scaling 29.921 inHg
             ' to 14.696 psia. For example, 25.0 inHg gives 25 / 29.921 * 14.696, about 12.28 psia.
-            ' The result is stored as Single, so the Double precision of CDbl is lost. sngBP
-            ' changes only here, so it follows sngBPHG only when the value is set through BP.
-            sngBP = CDbl(sngBPHG / 29.921) * 14.696
+            ' The result is stored as Single. sngBP changes only here, so it follows sngBPHG only
+            ' when the value is set through BP.
+            sngBP = sngBPHG / 29.921 * 14.696
             bolChangedFlag = True
         End Set
     End Property

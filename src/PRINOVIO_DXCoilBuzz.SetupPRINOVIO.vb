@@ -36,13 +36,13 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         coilPRINOVIO.FPI = FPI
         WriteToDebugLog("FPI = " & coilPRINOVIO.FPI, False)
 
-        coilPRINOVIO.EDB = CType(sngEDB, Single)
+        coilPRINOVIO.EDB = sngEDB
         WriteToDebugLog("EDB = " & coilPRINOVIO.EDB, False)
 
-        coilPRINOVIO.EWB = CType(sngEWB, Single)
+        coilPRINOVIO.EWB = sngEWB
         WriteToDebugLog("EWB = " & coilPRINOVIO.EWB, False)
 
-        coilPRINOVIO.ALTD = CType(intElevation, Short)
+        coilPRINOVIO.ALTD = intElevation
         WriteToDebugLog("ALTD = " & coilPRINOVIO.ALTD, False)
 
         coilPRINOVIO.FlowType = 1
@@ -104,10 +104,10 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             coilPRINOVIO.ExecutionMode = "S"
             WriteToDebugLog("ExecutionMode = " & coilPRINOVIO.ExecutionMode, False)
 
-            coilPRINOVIO.TargetCapacity = CType(sngDesiredQt, Single)
+            coilPRINOVIO.TargetCapacity = sngDesiredQt
             WriteToDebugLog("TargetCapacity = " & coilPRINOVIO.TargetCapacity, False)
 
-            coilPRINOVIO.TargetLDB = CType(sngDesiredLDB, Single)
+            coilPRINOVIO.TargetLDB = sngDesiredLDB
             WriteToDebugLog("TargetLDB = " & coilPRINOVIO.TargetLDB, False)
 
             'Only calculate a min LWB if we can perform the proper psychro calculations
@@ -122,9 +122,9 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             ' formats to "51.3", so a request of 51.3 targets the LDB. A negative request skips
             ' this and is passed through as is.
             If sngDesiredLWB >= 0 AndAlso sngDesiredLWB <= Val(String.Format("{0:#.0}", sngMinLWB)) Then
-                coilPRINOVIO.TargetLWB = CType(sngDesiredLDB, Single)
+                coilPRINOVIO.TargetLWB = sngDesiredLDB
             Else
-                coilPRINOVIO.TargetLWB = CType(sngDesiredLWB, Single)
+                coilPRINOVIO.TargetLWB = sngDesiredLWB
             End If
             WriteToDebugLog("TargetLWB = " & coilPRINOVIO.TargetLWB, False)
         End If
@@ -221,10 +221,10 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         WriteToDebugLog("TubeSurface = " & coilPRINOVIO.TubeSurface, False)
         WriteToDebugLog("RifledTube = " & coilPRINOVIO.RifledTube, False)
 
-        coilPRINOVIO.FinHeight = CType(sngFinHeight, Single)
+        coilPRINOVIO.FinHeight = sngFinHeight
         WriteToDebugLog("FinHeight = " & coilPRINOVIO.FinHeight, False)
 
-        coilPRINOVIO.FinLength = CType(sngFinLength, Single)
+        coilPRINOVIO.FinLength = sngFinLength
         WriteToDebugLog("FinLength = " & coilPRINOVIO.FinLength, False)
 
         coilPRINOVIO.Conn_Tube = "L"
@@ -241,7 +241,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
         ' The value is rounded to five decimals, so any extra precision from the Single-to-Double
         ' conversion is removed.
-        coilPRINOVIO.TubeThickness = Round(Convert.ToDouble(sngTubeWallThickness), 5)
+        coilPRINOVIO.TubeThickness = Round(sngTubeWallThickness, 5)
         WriteToDebugLog("TubeThickness = " & coilPRINOVIO.TubeThickness, False)
 
         coilPRINOVIO.TubeMatl = "CU"
@@ -267,10 +267,10 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         coilPRINOVIO.SUPHT = intSuperHeat
         WriteToDebugLog("SuperHeat = " & coilPRINOVIO.SUPHT, False)
 
-        coilPRINOVIO.Trss = CType(sngSatSuctionTemp, Single)
+        coilPRINOVIO.Trss = sngSatSuctionTemp
         WriteToDebugLog("SuctionTemp = " & coilPRINOVIO.Trss, False)
 
-        coilPRINOVIO.Trliq = CType(sngLiquidTemp, Single)
+        coilPRINOVIO.Trliq = sngLiquidTemp
         WriteToDebugLog("LiquidTemp = " & coilPRINOVIO.Trliq, False)
 
         WriteToDebugLog("SetupPRINOVIO() - Finished setting PRINOVIO properties.", False)
