@@ -56,9 +56,9 @@ Partial Public Class PRINOVIO_CWCoil
             ' string cases case-insensitive.
             Select Case strTubeDia
                 Case "5/8"
-                    intFPImin = 6
+                    intFPImin = cstMin58FPI
                 Case Else 'All tubes are 1/2 or 3/8.
-                    intFPImin = 8
+                    intFPImin = cstMin12FPI
             End Select
 
             sngDesiredCircuitRatio = 0
@@ -789,7 +789,7 @@ Partial Public Class PRINOVIO_CWCoil
 
     End Sub
     Private Sub CheckEDB()
-        If sngEDB < 65 Or sngEDB > 120 Then
+        If sngEDB < cstCoolARIminEDB Or sngEDB > cstCoolARImaxEDB Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "EDB, "
         End If
@@ -813,11 +813,11 @@ Partial Public Class PRINOVIO_CWCoil
 
         ' Counts as sensible when QS is over 95% of QT, for example 96 of 100. Sensible coils
         ' allow face velocities of 100 to 1500, others 100 to 800.
-        If IsSensible AndAlso (Me.sngActFaceVelocity < 100 Or Me.sngActFaceVelocity > 1500) Then
+        If IsSensible AndAlso (Me.sngActFaceVelocity < cstCoolARIminFV Or Me.sngActFaceVelocity > cstSensibleCoolARImaxFV) Then
             ' Check FV for Sensible Cooling coils.
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "FV, "
-        ElseIf Not IsSensible AndAlso (Me.sngActFaceVelocity < 100 Or Me.sngActFaceVelocity > 800) Then
+        ElseIf Not IsSensible AndAlso (Me.sngActFaceVelocity < cstCoolARIminFV Or Me.sngActFaceVelocity > cstCoolARImaxFV) Then
             ' Check FV for Chilled Water coils.
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "FV, "
@@ -838,13 +838,13 @@ Partial Public Class PRINOVIO_CWCoil
         Select Case strTubeDia
 
             Case "1/2"
-                MaxFinHeight = 72.5
+                MaxFinHeight = cstMax4CH
             Case "5/8"
 
                 Select Case strCoilType
 
                     Case "CW", "HW", "DX"
-                        MaxFinHeight = 72.0
+                        MaxFinHeight = cstMax5CH
                 End Select
 
         End Select
@@ -869,7 +869,7 @@ Partial Public Class PRINOVIO_CWCoil
     Private Sub CheckFrostFinSurfaceTemp()
 
         ' Minimum fin surface temperature of 35 F (1.67°C) needed for dripping moisture from coil.
-        If Me.dlbOutTCollar <= 35 And intGlycolPercentage > 0 Then
+        If Me.dlbOutTCollar <= AriFrostFinSurfaceTemp And intGlycolPercentage > 0 Then
             ' Only glycol coils are flagged, and 35 °F itself counts as frosting. ValidARIRange
             ' searches for this message text, so the wording must stay in step with it.
             intErrorNum = intErrorNum + 1
@@ -884,15 +884,15 @@ Partial Public Class PRINOVIO_CWCoil
         Select Case intGlycolPercentage
 
             Case Is > 0
-                velocityLimit = 6.0 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
+                velocityLimit = cstCoolARImaxGV 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
 
             Case Else   'Hydronic/Chilled Water
-                velocityLimit = 6.0
+                velocityLimit = cstCoolARImaxWV
 
         End Select
 
         ' Both branches allow 6.0, and a negative velocity is also flagged.
-        If Me.sngGlycolVelocity < 0 Or Me.sngGlycolVelocity > velocityLimit Then
+        If Me.sngGlycolVelocity < cstCoolARIminWV Or Me.sngGlycolVelocity > velocityLimit Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "WV, "
         End If
@@ -905,15 +905,15 @@ Partial Public Class PRINOVIO_CWCoil
         Select Case intGlycolPercentage
 
             Case Is > 0
-                temperatureLimit = 85.0 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
+                temperatureLimit = cstCoolARImaxEWBG 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
 
             Case Else                               'Hydronic/Chilled Water
-                temperatureLimit = 85.0
+                temperatureLimit = cstCoolARImaxEWB
 
         End Select
 
         ' The allowed EWB is 60 to 85, with or without glycol.
-        If sngEWB < 60 Or sngEWB > temperatureLimit Then
+        If sngEWB < cstCoolARIminEWB Or sngEWB > temperatureLimit Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "EWB, "
         End If
@@ -926,10 +926,10 @@ Partial Public Class PRINOVIO_CWCoil
         Select Case intGlycolPercentage
 
             Case Is > 0
-                reLimit = 700 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
+                reLimit = cstCoolARIminReynoldsG 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
 
             Case Else '(Glycol%==0)
-                reLimit = 3100
+                reLimit = cstCoolARIminReynolds
 
         End Select
 
@@ -950,16 +950,16 @@ Partial Public Class PRINOVIO_CWCoil
 
             Case Is > 0 'Hydronic/Chilled Water with Unknown non-zero Glycol %'s
 
-                minEWT = 0.0 '32 °F should be a more practical fluid temperature...
-                maxEWT = 90.0
+                minEWT = cstCoolARIminEGT '32 °F should be a more practical fluid temperature...
+                maxEWT = cstCoolARImaxEGT
 
             Case Else   'Hydronic/Chilled Water
-                minEWT = AriFrostFinSurfaceTemp
-                maxEWT = 90.0
+                minEWT = cstCoolARIminEWT
+                maxEWT = cstCoolARImaxEWT
 
         End Select
 
-        ' Glycol allows an EWT from 0 to 90. Plain water starts at AriFrostFinSurfaceTemp.
+        ' Glycol allows an EWT from 0 to 90, plain water from 35 to 90.
         If sngEWT < minEWT Or sngEWT > maxEWT Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "EWT, "

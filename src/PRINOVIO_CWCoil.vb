@@ -642,8 +642,8 @@ Partial Public Class PRINOVIO_CWCoil
 
 
     ''' <summary>
-    ''' The limits of 0.5 and 6 ft/s equal cstCoolminWV and cstCoolmaxWV. Glycol and water give the
-    ''' same result. Between the limits nothing is assigned, so the function returns 0.
+    ''' Glycol and water give the same result. Between the limits nothing is assigned, so the
+    ''' function returns 0.
     ''' </summary>
     Private Function FluidVelocityStatus() As Short
         '***********************************************************
@@ -652,19 +652,19 @@ Partial Public Class PRINOVIO_CWCoil
         '   4 = FLUID VELOCITY TOO HIGH sngGlycolVelocity > 6.
         '***********************************************************
         If intGlycolPercentage > 0 Then
-            If sngGlycolVelocity < 0.5 Then
+            If sngGlycolVelocity < cstCoolminWV Then
                 FluidVelocityStatus = 2
-            ElseIf sngGlycolVelocity > 6 Then
+            ElseIf sngGlycolVelocity > cstCoolmaxGV Then
                 FluidVelocityStatus = 4
-            ElseIf sngGlycolVelocity < 0 Or sngGlycolVelocity > 6 Then
+            ElseIf sngGlycolVelocity < 0 Or sngGlycolVelocity > cstCoolmaxGV Then
                 FluidVelocityStatus = 1
             End If
         Else
-            If sngGlycolVelocity < 0.5 Then
+            If sngGlycolVelocity < cstCoolminWV Then
                 FluidVelocityStatus = 2
-            ElseIf sngGlycolVelocity > 6 Then
+            ElseIf sngGlycolVelocity > cstCoolmaxWV Then
                 FluidVelocityStatus = 4
-            ElseIf sngGlycolVelocity < 0 Or sngGlycolVelocity > 6 Then
+            ElseIf sngGlycolVelocity < 0 Or sngGlycolVelocity > cstCoolmaxWV Then
                 FluidVelocityStatus = 1
             End If
         End If

@@ -550,7 +550,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                     strARIError = strARIError & "FPI>14, "
                 End If
 
-                If strTubeDia = "1/2" And intFPI < 8 Then
+                If strTubeDia = "1/2" And intFPI < cstMin12FPI Then
                     intErrorNum = intErrorNum + 1
                     strARIError = strARIError & "FPI<8, "
                 End If
@@ -603,35 +603,35 @@ Partial Public Class PRINOVIO_DXCoilBuzz
     End Sub
 
     Private Sub CheckSuctionTemp()
-        If sngSatSuctionTemp < 30 Or sngSatSuctionTemp > 55 Then
+        If sngSatSuctionTemp < cstDXminST Or sngSatSuctionTemp > cstDXmaxST Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "SuctionT, "
         End If
     End Sub
 
     Private Sub CheckLiqTemp()
-        If sngLiquidTemp < 80 Or sngLiquidTemp > 135 Then
+        If sngLiquidTemp < cstDXminLIQT Or sngLiquidTemp > cstDXmaxLIQT Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "LiquidT, "
         End If
     End Sub
 
     Private Sub CheckSHTemp()
-        If intSuperHeat < 6 Or intSuperHeat > 15 Then
+        If intSuperHeat < cstDXminSH Or intSuperHeat > cstDXmaxSH Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "Superheat, "
         End If
     End Sub
 
     Private Sub CheckEWB()
-        If sngEWB > 85 Then
+        If sngEWB > cstDXARImaxEWB Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "EWB, "
         End If
     End Sub
 
     Private Sub CheckEDB()
-        If sngEDB < 65 Or sngEDB > 100 Then
+        If sngEDB < cstDXARIminEDB Or sngEDB > cstDXARImaxEDB Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError + "EDB, "
         End If
@@ -650,10 +650,10 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         ' left set for other code.
         IsSensible = (dblOutQS > 0.95 * dblOutQT)
 
-        If IsSensible AndAlso (sngActFaceVelocity < 100 Or sngActFaceVelocity > 1500) Then
+        If IsSensible AndAlso (sngActFaceVelocity < cstDXARIminFV Or sngActFaceVelocity > cstSensibleDXARImaxFV) Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError & "FV, "
-        ElseIf Not IsSensible AndAlso (sngActFaceVelocity < 100 Or sngActFaceVelocity > 800) Then
+        ElseIf Not IsSensible AndAlso (sngActFaceVelocity < cstDXARIminFV Or sngActFaceVelocity > cstDXARImaxFV) Then
             intErrorNum = intErrorNum + 1
             strARIError = strARIError & "FV, "
         End If
@@ -667,11 +667,11 @@ Partial Public Class PRINOVIO_DXCoilBuzz
         Dim isDehumidifyingCoil As Boolean = dblOutQS < 0.95 * dblOutQT
         Select Case strTubeDia
             Case "1/2"
-                maxHeight = 72.0
+                maxHeight = cstMax4CH
             Case "5/8"
                 Select Case strCoilType
                     Case "CW", "HW", "DX"
-                        maxHeight = 72.0
+                        maxHeight = cstMax5CH
                 End Select
         End Select
         ' maxHeight stays 0 for unlisted tube sizes or coil types, so the test never holds for
@@ -692,9 +692,9 @@ Partial Public Class PRINOVIO_DXCoilBuzz
     Private Sub CheckTubePD()
         strRefrigPDNotice = ""
         ' 8 to 15 psig falls to the 2-8 message, as 10 psig does.
-        If sngTubesidePD > 15 Then
+        If sngTubesidePD > cstDXmaxRPD Then
             strRefrigPDNotice = "Refrigerant PD of " & String.Format("{0:0.00}", sngTubesidePD) & " psig is higher than the maximum recommended of 15 psig"
-        ElseIf sngTubesidePD < 2 OrElse sngTubesidePD > 8 Then
+        ElseIf sngTubesidePD < cstDXminRPD OrElse sngTubesidePD > cstDXmaxWarningRPD Then
             strRefrigPDNotice = "Refrigerant Pressure Drop of " & String.Format("{0:0.00}", sngTubesidePD) & " psig is outside the range of 2-8 psig recommended for application.  Consult Factory to change selection to meet criteria."
         End If
     End Sub

@@ -92,7 +92,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                     End If
                 End If
                 sngEWB -= 1
-            Loop While sngEWB > 45
+            Loop While sngEWB > cstDXminEWB
             ' Zeroing intGoodCircuits makes the selection block below do nothing.
             If Not allSensible Then
                 intGoodCircuits = 0

@@ -37,9 +37,9 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             Select Case strTubeDia
                 ' 5/8 inch tube allows down to 6 FPI, and every other size stops at 8.
                 Case "5/8"
-                    intFPImin = 6
+                    intFPImin = cstMin58FPI
                 Case Else
-                    intFPImin = 8
+                    intFPImin = cstMin12FPI
             End Select
 
             sngDesiredCircuitRatio = 0
