@@ -784,7 +784,7 @@ Partial Public Class PRINOVIO_CWCoil
 
     Public ReadOnly Property OutTCollar() As Double
         Get
-            OutTCollar = dlbOutTCollar
+            OutTCollar = dblOutTCollar
         End Get
     End Property
 
@@ -889,19 +889,18 @@ Partial Public Class PRINOVIO_CWCoil
 
     Public ReadOnly Property ModelNumber() As String
         Get
-            ' The tube code stays "5" for any diameter not listed below. Option Strict Off lets
-            ' the integer cases convert to text.
-            Dim constant As String = "5"
+            ' The tube code stays "5" for any diameter not listed below.
+            Dim tubeCode As String = "5"
 
             Select Case strTubeDia
                 Case "5/8"
-                    constant = 5
+                    tubeCode = "5"
                 Case "1/2"
-                    constant = 4
+                    tubeCode = "4"
                 Case "3/8"
-                    constant = 3
+                    tubeCode = "3"
                 Case "1-1/8"
-                    constant = 9
+                    tubeCode = "9"
             End Select
             ' Builds the model number from the tube code, circuit count, fin height x length x
             ' rows and FPI. Str puts a leading space before positive numbers, so the Trim calls
@@ -910,7 +909,7 @@ Partial Public Class PRINOVIO_CWCoil
             ' ratio 2 gives 2.5, which rounds to 2. A ratio of 0 makes the quotient infinite and
             ' CInt throws OverflowException. Example: 5/8 tube, 4 rows, ratio 1, fin 24 x 48, 10
             ' FPI and material "AL" give "5WC - 4 - 24 x 48 x 4 - 10 AL".
-            ModelNumber = Trim(constant) + "WC - " + CStr(CInt(NumRows / sngCircuitRatio)) + " - " + Trim(sngFinHeight) + " x " + Trim(sngFinLength) + " x " + Trim(Str(intRows)) + " - " + Trim(Str(intFPI)) + " " + strFinMaterial
+            ModelNumber = Trim(tubeCode) + "WC - " + CStr(CInt(NumRows / sngCircuitRatio)) + " - " + Trim(sngFinHeight) + " x " + Trim(sngFinLength) + " x " + Trim(Str(intRows)) + " - " + Trim(Str(intFPI)) + " " + strFinMaterial
 
         End Get
     End Property

@@ -92,7 +92,7 @@ Partial Public Class PRINOVIO_CWCoil
             dblOutFluidPD = fluidObject.OutDelPrCoil(1)
             dblOutAPD = fluidObject.OutAPD(1)
             dblOutFluidVelocity = fluidObject.OutFluidVelocity(1)
-            dlbOutTCollar = fluidObject.OutTCollar(1)
+            dblOutTCollar = fluidObject.OutTCollar(1)
             dblOutFluidVol = fluidObject.OutFluidVolume(1)
             strOutSupplyConn = fluidObject.OutSupplyConn(1)
             strOutReturnConn = fluidObject.OutReturnConn(1)

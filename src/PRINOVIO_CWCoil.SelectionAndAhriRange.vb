@@ -463,8 +463,8 @@ Partial Public Class PRINOVIO_CWCoil
 
                 Dim opRow As Integer
                 opRow = 1
-                Dim cdbTest As Single
-                cdbTest = 0
+                Dim lowestLDB As Single
+                lowestLDB = 0
 
                 Dim prinovioPsychAssembly As System.Reflection.Assembly = System.Reflection.Assembly.LoadFile(prinovioPsychAssemblyPath)
                 Dim psychType As Type = prinovioPsychAssembly.GetType("HDPsyTechDLL.clsHDPsyTechDLL")
@@ -481,11 +481,11 @@ Partial Public Class PRINOVIO_CWCoil
                 WriteToDebugLog("CalculatePRINOVIOWaterCoilSelection() - PRINOVIO .Execute() result = " & retval, True)
                 ' Picks the output row with the lowest leaving dry bulb, keeping the earliest one
                 ' on a tie. Rows are indexed from 1 to OutCount.
-                cdbTest = fluidObject.OutLDB(1)
+                lowestLDB = fluidObject.OutLDB(1)
 
                 For rowNum As Integer = 1 To fluidObject.OutCount
-                    If fluidObject.OutLDB(rowNum) < cdbTest Then
-                        cdbTest = fluidObject.OutLDB(rowNum)
+                    If fluidObject.OutLDB(rowNum) < lowestLDB Then
+                        lowestLDB = fluidObject.OutLDB(rowNum)
                         opRow = rowNum
                     End If
                 Next
@@ -706,7 +706,7 @@ Partial Public Class PRINOVIO_CWCoil
 
         ElseIf strARIError.IndexOf("Surface Temperature of") > 0 Then
 
-            strARIError = "Surface Temperature of " & Math.Round(dlbOutTCollar, 2) & " °F is below 35.00 °F [1.67 °C].  Frosting may occur during operation resulting in increased air pressure drop and reduced capacity over time."
+            strARIError = "Surface Temperature of " & Math.Round(dblOutTCollar, 2) & " °F is below 35.00 °F [1.67 °C].  Frosting may occur during operation resulting in increased air pressure drop and reduced capacity over time."
             strARICertMessage = ARINotCertified
 
             Return AhriCertificationLevel.NotCertified
@@ -828,9 +828,8 @@ Partial Public Class PRINOVIO_CWCoil
     ' Check if an ARI selection has a chance of moisture carryover.
     Private Sub CheckMoistureCarryover()
 
-        ' This local flag is true when QS is below 95% of QT, the opposite test from
-        ' CheckFaceVelocity, and it hides the member of the same name.
-        Dim IsSensible As Boolean = dblOutQS < 0.95 * dblOutQT
+        ' True when QS is below 95% of QT, the opposite test from CheckFaceVelocity.
+        Dim isDehumidifyingCoil As Boolean = dblOutQS < 0.95 * dblOutQT
         Dim MaxFinHeight As Single
 
         ' Tube sizes or coil types not listed leave MaxFinHeight at 0, so no fin height can be
@@ -850,7 +849,7 @@ Partial Public Class PRINOVIO_CWCoil
         End Select
 
         ' Fins over 60 up to MaxFinHeight are flagged. Taller fins are not flagged here.
-        If IsSensible AndAlso (sngFinHeight > 60 AndAlso sngFinHeight <= MaxFinHeight) Then
+        If isDehumidifyingCoil AndAlso (sngFinHeight > 60 AndAlso sngFinHeight <= MaxFinHeight) Then
             intErrorNum += 1
             strARIError += "Dehumidifying coils with fins taller than 60"" may experience moisture carryover."
         End If
@@ -869,11 +868,11 @@ Partial Public Class PRINOVIO_CWCoil
     Private Sub CheckFrostFinSurfaceTemp()
 
         ' Minimum fin surface temperature of 35 F (1.67°C) needed for dripping moisture from coil.
-        If Me.dlbOutTCollar <= AriFrostFinSurfaceTemp And intGlycolPercentage > 0 Then
+        If Me.dblOutTCollar <= AriFrostFinSurfaceTemp And intGlycolPercentage > 0 Then
             ' Only glycol coils are flagged, and 35 °F itself counts as frosting. ValidARIRange
             ' searches for this message text, so the wording must stay in step with it.
             intErrorNum = intErrorNum + 1
-            strARIError = strARIError + "Surface Temperature of " & Math.Round(dlbOutTCollar, 2) & " °F is below 35.00 °F [1.67 °C].  Frosting may occur during operation resulting in increased air pressure drop and reduced capacity over time."
+            strARIError = strARIError + "Surface Temperature of " & Math.Round(dblOutTCollar, 2) & " °F is below 35.00 °F [1.67 °C].  Frosting may occur during operation resulting in increased air pressure drop and reduced capacity over time."
         End If
 
     End Sub

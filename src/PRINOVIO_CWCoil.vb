@@ -40,7 +40,7 @@ Partial Public Class PRINOVIO_CWCoil
     ' returned value for airside pressure drop
     Private dblOutAPD As Double
     ' returned value for coil collar temperature
-    Private dlbOutTCollar As Double
+    Private dblOutTCollar As Double
     ' returned value for water volume
     Private dblOutFluidVol As Double
     ' returned value for supply connection size
@@ -562,34 +562,34 @@ Partial Public Class PRINOVIO_CWCoil
     Private Sub SetMeanGlycolTemp(ByRef qtValue As Double)
         '*************************************************
         '*************************************************
-        Dim newGlycolTemp As Double
-        Dim currentGlycolTemp As Double
+        Dim newSpecificHeat As Double
+        Dim currentSpecificHeat As Double
         Dim dict As Dictionary(Of Double, Double) = New Dictionary(Of Double, Double)
         Dim countLoopLimit As Integer = 0
 
         ' This is the starting specific heat guess. sngTotalGlycolFlowRate must already be set,
         ' because the loop divides by it.
-        newGlycolTemp = 1
+        newSpecificHeat = 1
 
         ' This loop alternates between specific heat and mean fluid temperature until the specific
         ' heat changes by less than 0.005. It stops early, without an error, on NaN, on a rounded
         ' value already seen (a cycle) or after 100 passes. dblMeanGT then keeps its last computed
-        ' value. The loop variables hold specific heat values.
+        ' value.
         Do
             countLoopLimit += 1
-            Dim tempKey As Double = Math.Round(newGlycolTemp, 2)
-            If Double.IsNaN(newGlycolTemp) OrElse dict.ContainsKey(tempKey) OrElse countLoopLimit > 100 Then
+            Dim specificHeatKey As Double = Math.Round(newSpecificHeat, 2)
+            If Double.IsNaN(newSpecificHeat) OrElse dict.ContainsKey(specificHeatKey) OrElse countLoopLimit > 100 Then
                 Exit Sub
             End If
-            dict.Add(tempKey, tempKey)
+            dict.Add(specificHeatKey, specificHeatKey)
 
-            currentGlycolTemp = newGlycolTemp
+            currentSpecificHeat = newSpecificHeat
             ' The mean fluid temperature is EWT plus half the fluid rise at the current specific
             ' heat. For example, EWT 45, qtValue 100000 Btu/h, flow 50000 lb/h and a specific heat
             ' of 1 give 46.
-            dblMeanGT = sngEWT + qtValue / (2 * sngTotalGlycolFlowRate * currentGlycolTemp)
-            newGlycolTemp = GlycolSpecificHeat(dblMeanGT)
-        Loop Until Math.Abs(currentGlycolTemp - newGlycolTemp) < 0.005
+            dblMeanGT = sngEWT + qtValue / (2 * sngTotalGlycolFlowRate * currentSpecificHeat)
+            newSpecificHeat = GlycolSpecificHeat(dblMeanGT)
+        Loop Until Math.Abs(currentSpecificHeat - newSpecificHeat) < 0.005
 
     End Sub
 
@@ -796,7 +796,7 @@ Partial Public Class PRINOVIO_CWCoil
     Private Function GetTotalExternalArea(ByRef qtValue As Single) As Double
         '***********************************************************************
         Dim gVelocity As Double
-        Dim gThermalResistance As Double
+        Dim gKinematicViscosity As Double
         Dim Kf As Double
         Dim viscosityf As Double
         Dim Cf As Double
@@ -806,13 +806,13 @@ Partial Public Class PRINOVIO_CWCoil
         Dim AirEnthalpyBoun As Double
         Dim SurfaceTemp2 As Double
         Dim MeanGlycolTemp As Single
-        Dim AirMeanTemp As Double
+        Dim AirMeanEnthalpy As Double
         Dim RaW_AT As Double
         Dim WetResistanceRatio As Double
-        Dim HeatTransferAreaWet As Double
+        Dim DrySectionHeat As Double
         Dim Temp_AEB_Counter As Single
         Dim Temp_AEB_Pass As Double
-        Dim CapacityNTU As Double
+        Dim LogMeanTempDiff As Double
         Dim hc As Double
         Dim EnteringAirSurfaceTemp As Single
         Dim LeavingAirSurfaceTemp As Single
@@ -826,7 +826,7 @@ Partial Public Class PRINOVIO_CWCoil
         Dim RmW As Double
         Dim SpecificHeatCP As Double
         Dim SurfaceTemp As Single
-        Dim LengthBiggerThan25Factor As Single
+        Dim LengthToTubeIDRatio As Single
         Dim HTFactor As Single
         Dim gHeatTFunction As Single
         Dim R1_In25Range As Single
@@ -865,7 +865,7 @@ Partial Public Class PRINOVIO_CWCoil
             viscosityf = GlycolViscosity(dblMeanGT)
 
             ' converts lbm/(ft*hr to lbm/(ft*s)
-            gThermalResistance = viscosityf / (224500 * gdensity)
+            gKinematicViscosity = viscosityf / (224500 * gdensity)
 
             ' FOR cooling coil water -> gdensity is also a gravity term
             sngTotalGlycolFlowRate = sngGPM / intNumberOfBanks * gdensity * 500
@@ -880,13 +880,12 @@ Partial Public Class PRINOVIO_CWCoil
             ' ft/s.
             sngGlycolVelocity = gVelocity / (224500 * gdensity)
 
-            ' TubeID is in inches, so dividing by 12 gives feet. gThermalResistance acts as the
-            ' kinematic viscosity in Re = V·D/ν.
-            dblReynoldsNum = sngGlycolVelocity * clsPhysConfig.TubeID / (12 * gThermalResistance)
+            ' TubeID is in inches, so dividing by 12 gives feet: Re = V·D/ν.
+            dblReynoldsNum = sngGlycolVelocity * clsPhysConfig.TubeID / (12 * gKinematicViscosity)
             HTFactor = 1
 
             ' This is the ratio of fin length to tube ID. It selects the correction band below.
-            LengthBiggerThan25Factor = sngFinLength / clsPhysConfig.TubeID
+            LengthToTubeIDRatio = sngFinLength / clsPhysConfig.TubeID
 
             ' Leaving here does not set bolCapTooHigh, so the result is 0 with no flag raised.
             If Double.IsNaN(dblReynoldsNum) Then
@@ -909,29 +908,29 @@ Partial Public Class PRINOVIO_CWCoil
                 ' linearly from the curve at the lower edge to the curve at the upper edge. For
                 ' example, a ratio of 60 takes 60% of the curve at 50 (value 1) and 40% of the
                 ' curve at 75. Below 25, and at 500 or more, a single curve is used.
-                If LengthBiggerThan25Factor < 25 Then 'tubelengthfactor for Length <25 in.
+                If LengthToTubeIDRatio < 25 Then 'tubelengthfactor for Length <25 in.
                     gHeatTFunction = _
                               1.712401 - 0.0003312894 * dblReynoldsNum + _
                               6.281569E-08 * dblReynoldsNum ^ 2 - _
                               5.414633E-12 * dblReynoldsNum ^ 3 + _
                               1.733872E-16 * dblReynoldsNum ^ 4
-                ElseIf LengthBiggerThan25Factor >= 25 And LengthBiggerThan25Factor < 50 Then
+                ElseIf LengthToTubeIDRatio >= 25 And LengthToTubeIDRatio < 50 Then
                     R1_In25Range = _
                               1.712401 - 0.0003312894 * dblReynoldsNum + _
                               6.281569E-08 * dblReynoldsNum ^ 2 - _
                               5.414633E-12 * dblReynoldsNum ^ 3 + _
                               1.733872E-16 * dblReynoldsNum ^ 4
                     R2_In25Range = 1
-                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((50 - LengthBiggerThan25Factor) / 25)
-                ElseIf LengthBiggerThan25Factor >= 50 And LengthBiggerThan25Factor < 75 Then
+                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((50 - LengthToTubeIDRatio) / 25)
+                ElseIf LengthToTubeIDRatio >= 50 And LengthToTubeIDRatio < 75 Then
                     R1_In25Range = 1
                     R2_In25Range = _
                         0.5748875 + 0.0002241561 * dblReynoldsNum - _
                         4.794713E-08 * dblReynoldsNum ^ 2 + _
                         4.641851E-12 * dblReynoldsNum ^ 3 - _
                         1.664469E-16 * dblReynoldsNum ^ 4
-                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((75 - LengthBiggerThan25Factor) / 25)
-                ElseIf LengthBiggerThan25Factor >= 75 And LengthBiggerThan25Factor < 100 Then
+                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((75 - LengthToTubeIDRatio) / 25)
+                ElseIf LengthToTubeIDRatio >= 75 And LengthToTubeIDRatio < 100 Then
                     R1_In25Range = _
                         0.5748875 + 0.0002241561 * dblReynoldsNum - _
                         4.794713E-08 * dblReynoldsNum ^ 2 + _
@@ -942,8 +941,8 @@ Partial Public Class PRINOVIO_CWCoil
                         2.947252E-08 * dblReynoldsNum ^ 2 + _
                         1.931469E-12 * dblReynoldsNum ^ 3 - _
                         4.52728E-17 * dblReynoldsNum ^ 4
-                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((100 - LengthBiggerThan25Factor) / 25)
-                ElseIf LengthBiggerThan25Factor >= 100 And LengthBiggerThan25Factor < 150 Then
+                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((100 - LengthToTubeIDRatio) / 25)
+                ElseIf LengthToTubeIDRatio >= 100 And LengthToTubeIDRatio < 150 Then
                     R1_In25Range = _
                         0.492085 + 0.000197677 * dblReynoldsNum - _
                         2.947252E-08 * dblReynoldsNum ^ 2 + _
@@ -954,8 +953,8 @@ Partial Public Class PRINOVIO_CWCoil
                         8.15469E-08 * dblReynoldsNum ^ 2 + _
                         6.889958E-12 * dblReynoldsNum ^ 3 - _
                         2.191246E-16 * dblReynoldsNum ^ 4
-                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((150 - LengthBiggerThan25Factor) / 50)
-                ElseIf LengthBiggerThan25Factor >= 150 And LengthBiggerThan25Factor < 250 Then
+                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((150 - LengthToTubeIDRatio) / 50)
+                ElseIf LengthToTubeIDRatio >= 150 And LengthToTubeIDRatio < 250 Then
                     R1_In25Range = _
                         0.05583115 + 0.0004399479 * dblReynoldsNum - _
                         8.15469E-08 * dblReynoldsNum ^ 2 + _
@@ -966,8 +965,8 @@ Partial Public Class PRINOVIO_CWCoil
                         8.979356E-08 * dblReynoldsNum ^ 2 + _
                         7.715178E-12 * dblReynoldsNum ^ 3 - _
                         2.509077E-16 * dblReynoldsNum ^ 4
-                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((250 - LengthBiggerThan25Factor) / 100)
-                ElseIf LengthBiggerThan25Factor >= 250 And LengthBiggerThan25Factor < 500 Then
+                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((250 - LengthToTubeIDRatio) / 100)
+                ElseIf LengthToTubeIDRatio >= 250 And LengthToTubeIDRatio < 500 Then
                     R1_In25Range = _
                         -0.08048907 + 0.0004853104 * dblReynoldsNum - _
                         8.979356E-08 * dblReynoldsNum ^ 2 + _
@@ -978,7 +977,7 @@ Partial Public Class PRINOVIO_CWCoil
                         6.064335E-08 * dblReynoldsNum ^ 2 + _
                         4.094915E-12 * dblReynoldsNum ^ 3 - _
                         1.020834E-16 * dblReynoldsNum ^ 4
-                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((500 - LengthBiggerThan25Factor) / 250)
+                    gHeatTFunction = R2_In25Range - (R2_In25Range - R1_In25Range) * ((500 - LengthToTubeIDRatio) / 250)
                 Else
                     gHeatTFunction = _
                         -0.1054744 + 0.0004096119 * dblReynoldsNum - _
@@ -1057,15 +1056,13 @@ Partial Public Class PRINOVIO_CWCoil
             ' but when the coil is fully wet the entering air dew point temperature must be considered.
 
             If bolFullyWet = True Then
-                ' AirMeanTemp is an average of enthalpies, and it is passed to GetSurfaceTemp as
-                ' such.
-                AirMeanTemp = 0.5 * (dblEnteringAirEnth + dblLeavingAirEnth)
+                AirMeanEnthalpy = 0.5 * (dblEnteringAirEnth + dblLeavingAirEnth)
             Else
-                AirMeanTemp = 0.5 * (AirEnthalpyBoun + dblLeavingAirEnth)
+                AirMeanEnthalpy = 0.5 * (AirEnthalpyBoun + dblLeavingAirEnth)
             End If
 
             ' Get the surface temperature
-            SurfaceTemp = GetSurfaceTemp(DryResistanceRatio, MeanGlycolTemp, AirMeanTemp)
+            SurfaceTemp = GetSurfaceTemp(DryResistanceRatio, MeanGlycolTemp, AirMeanEnthalpy)
 
             finSurfaceTemp = SurfaceTemp
 
@@ -1095,18 +1092,18 @@ Partial Public Class PRINOVIO_CWCoil
                 ' The branch below reads bolFullyDry as this call leaves it.
                 CheckIfFullyDry()
 
-                ' In the partly wet case, HeatTransferAreaWet holds the dry-section heat in Btu/h:
-                ' air mass flow times the enthalpy drop down to the boundary. 0.243 is the
+                ' In the partly wet case, the dry-section heat in Btu/h is the air mass flow times
+                ' the enthalpy drop down to the boundary. 0.243 is the
                 ' moist-air specific heat that turns this heat into a dry-bulb drop. The dry area
                 ' is this heat times the sum of tube, air and metal resistances, divided by the
                 ' log-mean difference.
                 If bolFullyDry = False Then
                     ' a check must be done in order that the leaving air dry bulb temperature
                     ' is higher than the entering water temperature
-                    HeatTransferAreaWet = sngAirMassFlow * (dblEnteringAirEnth - dblAirEnthalpyBoun)
+                    DrySectionHeat = sngAirMassFlow * (dblEnteringAirEnth - dblAirEnthalpyBoun)
 
                     ' compute the leaving air dry bulb temperature
-                    Temp_AEB_Pass = sngEDB - HeatTransferAreaWet / (0.243 * sngAirMassFlow)
+                    Temp_AEB_Pass = sngEDB - DrySectionHeat / (0.243 * sngAirMassFlow)
 
                     ' estimate the leaving water temperature based upon dry and wet portions of the coil
                     LeavingWaterTemp = sngLWT - HeatCapacityRatio * (dblEnteringAirEnth - dblAirEnthalpyBoun)
@@ -1121,7 +1118,7 @@ Partial Public Class PRINOVIO_CWCoil
                     ' compute the mean temp. difference between entering air and leaving water
                     ' then compute the log mean temp. difference between the dry and wet portions
                     ' of the coil
-                    CapacityNTU = (sngEDB - sngLWT - (Temp_AEB_Pass - LeavingWaterTemp)) / Log((sngEDB - sngLWT) / (Temp_AEB_Pass - LeavingWaterTemp))
+                    LogMeanTempDiff = (sngEDB - sngLWT - (Temp_AEB_Pass - LeavingWaterTemp)) / Log((sngEDB - sngLWT) / (Temp_AEB_Pass - LeavingWaterTemp))
                 Else
                     ' the coil is considered to be dry
                     bolFullyWet = False
@@ -1129,8 +1126,8 @@ Partial Public Class PRINOVIO_CWCoil
                     ' no wet portion capacity
                     hc = 0
 
-                    HeatTransferAreaWet = sngAirMassFlow * (dblEnteringAirEnth - dblLeavingAirEnth)
-                    Temp_AEB_Counter = sngEDB - HeatTransferAreaWet / (0.243 * sngAirMassFlow)
+                    DrySectionHeat = sngAirMassFlow * (dblEnteringAirEnth - dblLeavingAirEnth)
+                    Temp_AEB_Counter = sngEDB - DrySectionHeat / (0.243 * sngAirMassFlow)
 
                     ' For a fully dry coil the whole capacity is sensible. Leaving air meets
                     ' entering fluid, so the leaving air must stay warmer than EWT for the log
@@ -1142,11 +1139,11 @@ Partial Public Class PRINOVIO_CWCoil
                     End If
 
                     ' compute the mean temp. difference between entering air and water
-                    CapacityNTU = (sngEDB - sngLWT - (Temp_AEB_Counter - sngEWT)) / Log((sngEDB - sngLWT) / (Temp_AEB_Counter - sngEWT))
+                    LogMeanTempDiff = (sngEDB - sngLWT - (Temp_AEB_Counter - sngEWT)) / Log((sngEDB - sngLWT) / (Temp_AEB_Counter - sngEWT))
                 End If
 
                 ' compute the area of the dry portion
-                dblDryCoilArea = HeatTransferAreaWet * (RmW + dblRaD + dblRmD) / CapacityNTU
+                dblDryCoilArea = DrySectionHeat * (RmW + dblRaD + dblRmD) / LogMeanTempDiff
 
                 ' Is coil considered fully dry?
                 If bolFullyDry = True Then
@@ -1161,7 +1158,7 @@ Partial Public Class PRINOVIO_CWCoil
 
                 ' no need to calculate dry portion - area remains zero
                 dblDryCoilArea = 0
-                HeatTransferAreaWet = 0
+                DrySectionHeat = 0
             End If
 
             ' remove the dry portion of the coil capacity - for a wet/dry condition
@@ -1171,7 +1168,7 @@ Partial Public Class PRINOVIO_CWCoil
             Else
                 ' The wet section carries whatever capacity the dry section did not. A zero or
                 ' negative remainder means the coil is dry.
-                hc = qtValue - HeatTransferAreaWet
+                hc = qtValue - DrySectionHeat
             End If
 
             ' check the whether the capacity has been totally removed by the dry portion of the coil

@@ -33,7 +33,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
             Dim PRINOVIOExecute As Integer
             Dim circuitNum, numberTubes, rows As Integer
             Dim serpentineCount As Integer = 0
-            Dim dblCircuitRatio As Single
+            Dim sngCircuitLoad As Single
             Dim prinovioDllPath As String
             Dim hdpsyTechDllPath As String
             Dim refpropDllPath As String
@@ -278,7 +278,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                         '****START IF THE CIRCUIT RATIO DOES NOT EXCEED DESIRED MAX OR MIN****
                         If (sngCircuitRating <= 2 AndAlso sngCircuitRating > 0) Then
                             ' The suction size is kept only with the circuiting selected below.
-                            Dim tempVar As String = prinovioObj.OutConnSize
+                            Dim outSuctionSize As String = prinovioObj.OutConnSize
                             WriteToDebugLog("CalculateTKSDXCoilRating() [" & circuitNum & "] - PRINOVIO OutConnSize() [" & prinovioObj.OutConnSize & "]", False)
 
                             If intDXCalcCount >= 2 Then
@@ -338,7 +338,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                             outQT = outQCoil
 
                             ' Total capacity in tons per circuit. (12000 BTU/hr = 1 ton)
-                            dblCircuitRatio = outQT / 12000.0F / circuitNum
+                            sngCircuitLoad = outQT / 12000.0F / circuitNum
 
                             WriteToDebugLog("CalculateTKSDXCoilRating() [" & circuitNum & "] - Circuit [" & circuitNum & "] is stored in valid circuits to return.", False)
                             WriteToDebugLog("CalculateTKSDXCoilRating() [" & circuitNum & "] - Total Capacity [" & outQCoil & "]", True)
@@ -354,18 +354,18 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                 Exit For
                             ElseIf sngTubesidePD < 0.25 AndAlso bolProgramLimits = True Then
                                 ' Skip this circuit.
-                            ElseIf strTubeDia = "3/8" AndAlso dblCircuitRatio < 0.25 AndAlso bolProgramLimits = True Then
+                            ElseIf strTubeDia = "3/8" AndAlso sngCircuitLoad < 0.25 AndAlso bolProgramLimits = True Then
                                 ' Skip this circuit.
-                            ElseIf strTubeDia = "1/2" AndAlso dblCircuitRatio < 0.5 AndAlso bolProgramLimits = True Then
+                            ElseIf strTubeDia = "1/2" AndAlso sngCircuitLoad < 0.5 AndAlso bolProgramLimits = True Then
                                 ' Skip this circuit.
-                            ElseIf strTubeDia = "5/8" AndAlso dblCircuitRatio < 0.75 AndAlso bolProgramLimits = True Then
+                            ElseIf strTubeDia = "5/8" AndAlso sngCircuitLoad < 0.75 AndAlso bolProgramLimits = True Then
                                 ' Skip this circuit.
                             ElseIf sngTubesidePD < 2 OrElse sngTubesidePD > 10 Then
                                 ' Skip this circuit.
                             Else
                                 ' This point is reached only for a coil pressure drop within 2 to
                                 ' 10 that also passed the tube-diameter tons-per-circuit limits.
-                                If (dblCircuitRatio > 0) Then
+                                If (sngCircuitLoad > 0) Then
 
                                     ' With limits off, or when all good circuits are requested,
                                     ' every accepted circuiting is kept in its own row of sngSerp.
@@ -441,7 +441,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                                 sngCalcTotalQs = outQS * intNumberOfBanks
                                                 sngActFaceVelocity = dblOutFaceVelocity
                                                 sngCircuitRatio = sngCircuitRating
-                                                strSuctionSize = tempVar
+                                                strSuctionSize = outSuctionSize
                                                 maxValidCircuit = circuitNum
                                                 maxTotalCapacity = outQT
                                             End If
@@ -491,7 +491,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                             sngActFaceVelocity = dblOutFaceVelocity
                                             sngDesiredCircuitRatio = sngCircuitRating
                                             sngCircuitRatio = sngCircuitRating
-                                            strSuctionSize = tempVar
+                                            strSuctionSize = outSuctionSize
                                             maxValidCircuit = circuitNum
                                         End If
                                     Else
@@ -553,7 +553,7 @@ Partial Public Class PRINOVIO_DXCoilBuzz
                                             sngActFaceVelocity = dblOutFaceVelocity
                                             sngDesiredCircuitRatio = sngCircuitRating
                                             sngCircuitRatio = sngCircuitRating
-                                            strSuctionSize = tempVar
+                                            strSuctionSize = outSuctionSize
                                             maxValidCircuit = circuitNum
                                             maxTotalCapacity = outQT
                                         Else

@@ -682,26 +682,25 @@ Partial Public Class PRINOVIO_DXCoilBuzz
     Public ReadOnly Property ModelNumber() As String
 
         Get
-            ' An unmatched tube diameter keeps "5". The integer cases are converted to String
-            ' implicitly under Option Strict Off.
-            Dim rowSpacing As String = "5"
+            ' An unmatched tube diameter keeps the tube code "5".
+            Dim tubeCode As String = "5"
 
             Select Case strTubeDia
                 Case "5/8"
-                    rowSpacing = 5
+                    tubeCode = "5"
                 Case "1/2"
-                    rowSpacing = 4
+                    tubeCode = "4"
                 Case "3/8"
-                    rowSpacing = 3
+                    tubeCode = "3"
                 Case "1-1/8"
-                    rowSpacing = 9
+                    tubeCode = "9"
             End Select
 
             ' CInt rounds halves to even, so 5 rows at ratio 2 (2.5) gives 2. A ratio of zero
             ' gives Infinity or NaN, and CInt then throws. Str puts a leading space before
             ' positive numbers, which Trim removes. Example: "5/8" tube, 24 x 48, 4 rows, ratio
             ' 0.5, 10 FPI, fin material "AL" gives "5DX - 8 - 24 x 48 x 4 - 10 AL".
-            Return Trim(rowSpacing) & "DX - " & CInt(NumRows / sngCircuitRatio) & " - " & Trim(CStr(sngFinHeight)) & " x " & Trim(CStr(sngFinLength)) & " x " & Trim(Str(intRows)) & " - " & Trim(Str(intFPI)) & " " & strFinMaterial
+            Return Trim(tubeCode) & "DX - " & CInt(NumRows / sngCircuitRatio) & " - " & Trim(CStr(sngFinHeight)) & " x " & Trim(CStr(sngFinLength)) & " x " & Trim(Str(intRows)) & " - " & Trim(Str(intFPI)) & " " & strFinMaterial
         End Get
     End Property
 

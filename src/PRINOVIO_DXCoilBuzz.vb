@@ -356,9 +356,9 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 		Dim dblLogPressure As Double
 		dblSatPressure = SaturationPressure(WB)
 
-		Dim HumRatio As Double
-		HumRatio = 0.62198 * dblSatPressure / (PSia - dblSatPressure) 'humidity ratio
-		dblHumRatio = ((1093 - 0.556 * WB) * HumRatio - 0.24 * (DB - WB)) / (1093 + 0.444 * DB - WB)
+		Dim dblSatHumRatio As Double
+		dblSatHumRatio = 0.62198 * dblSatPressure / (PSia - dblSatPressure) 'saturation humidity ratio
+		dblHumRatio = ((1093 - 0.556 * WB) * dblSatHumRatio - 0.24 * (DB - WB)) / (1093 + 0.444 * DB - WB)
 
 		' When DB is far above WB the wet-bulb formula can give a humidity ratio at or below zero.
 		' The floor keeps the vapour pressure positive so Log stays finite.
@@ -539,12 +539,12 @@ errHandler:
 
 	Private Sub CalculateConstantStuff()
 		On Error GoTo errHandler
-		Dim volume, sngVolMultiplier As Single
+		Dim sngVolume, sngVolMultiplier As Single
 		Dim strRefrigProp As String
 		Dim blnTrue As Boolean = True
 		Dim dblTemperature As Double
 		Dim dblPressure As Double
-		Dim densityLiq As Double
+		Dim dblVaporDensity As Double
 
 		strRefrigProp = ""
 		' Fresh instances each call, so no results from an earlier coil carry over.
@@ -594,16 +594,14 @@ errHandler:
 
 		sngStdFaceVelocity = sngSCFM / sngFaceArea
 		sngActFaceVelocity = sngCFM / sngFaceArea
-		' The local variable volume hides the Volume function inside this method, so the call must
-		' go through Me; without it the name resolves to the local Single.
-		volume = CSng(Me.Volume(sngBP, sngEDB, sngEWB))
+		sngVolume = CSng(Volume(sngBP, sngEDB, sngEWB))
 		sngVolMultiplier = 13.353531 'constant from NIST database
 
 		' Both branches give lb/h and equal sngSCFM * 60 / 13.353531, because SetSCFM scaled
 		' sngSCFM by the same ratio. SetSCFM must run first, with the same sngBP, sngEDB and
 		' sngEWB. Example: 2000 cfm at 13.6 ft³/lb gives about 8,824 lb/h.
 		If bolCalcSCFM = blnTrue Then
-			sngAirMassFlow = sngCFM * 60 / volume
+			sngAirMassFlow = sngCFM * 60 / sngVolume
 		Else
 			sngAirMassFlow = sngCFM * 60 / sngVolMultiplier
 		End If
@@ -621,10 +619,9 @@ errHandler:
 		dblLiquidEnthalpy = clsNistRefProp.Enthalpy(strRefrigProp, "TQ", "E", dblTemperature, 0)
 
 		dblPressure = dblSatPressLvg
-		' With quality 1 this is the saturated-vapour density at suction pressure.
-		' sngSpecificVolume is therefore a vapour value.
-		densityLiq = clsNistRefProp.Density(strRefrigProp, "PQ", "E", dblPressure, 1)
-		sngSpecificVolume = CSng(1 / densityLiq)
+		' Quality 1 takes the saturated-vapour density at suction pressure.
+		dblVaporDensity = clsNistRefProp.Density(strRefrigProp, "PQ", "E", dblPressure, 1)
+		sngSpecificVolume = CSng(1 / dblVaporDensity)
 
 		'new: calculate suction enthalpy using DX superheat
 		dblTemperature = sngSatSuctionTemp + intSuperHeat
