@@ -1243,10 +1243,8 @@ Partial Public Class PRINOVIO_CWCoil
             GetTotalExternalArea = AREA
 
         Catch ex As Exception
-            ' Any exception is caught and only its message is kept locally. The function then
-            ' returns whatever was assigned so far, normally 0, with no flag set.
-            Dim test As String
-            test = ex.Message
+            ' Any exception is caught and dropped. The function then returns whatever was
+            ' assigned so far, normally 0, with no flag set.
         End Try
 
     End Function

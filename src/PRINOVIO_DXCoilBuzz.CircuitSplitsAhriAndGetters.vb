@@ -454,7 +454,6 @@ Partial Public Class PRINOVIO_DXCoilBuzz
     Private Function ValidARIRange() As AhriCertificationLevel
         intErrorNum = 0
         strARIError = "("
-        ValidARIRange = CType(-1, AhriCertificationLevel)
 
         CheckFHFL()
         CheckFaceVelocity()

@@ -255,13 +255,12 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 	Private Sub SetSCFM()
 		' Per-bank flow. Single division by a zero bank count gives Infinity rather than an error.
 		sngCFM = sngCFMProvided / intNumberOfBanks
-		Dim blnTrue As Boolean = True
 
 		Dim sngVolMultiplier As Single ' Used to calculate SCFM to CFM when SCFM is used as input
 		Dim sngVolume As Single = CSng(Me.Volume(sngBP, sngEDB, sngEWB))
 		sngVolMultiplier = 13.353531 'constant from NIST database
 
-		If bolCalcSCFM = blnTrue Then
+		If bolCalcSCFM Then
 			' Example: at 14.0 ft³/lb, sngSCFM = sngCFM * 13.353531 / 14.0, about 0.954 * sngCFM.
 			sngSCFM = sngCFM * (sngVolMultiplier / sngVolume)
 		Else
@@ -272,15 +271,12 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 	End Sub
 
 	Private Function Volume(ByRef PSia As Single, ByRef DB As Single, ByRef WB As Single) As Double
-		Dim dblRH As Double = 0
-		Dim intType As Short
 		Dim dblHumRatio As Double
 
 		If WB = 0 Then
 			dblHumRatio = 0
 		Else
-			intType = 1
-			dblHumRatio = HumRat(PSia, DB, WB, dblRH, intType)
+			dblHumRatio = HumRat(PSia, DB, WB, 0, 1)
 		End If
 
 		' Ideal-gas volume in ft³/lb dry air; ×144 turns psia into lb/ft². Example: dry air at 80
@@ -290,11 +286,8 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 
 
 	Private Function SpecHeat(ByRef PSia As Single, ByRef DB As Single, ByRef WB As Single) As Double
-		Dim dblRH As Double
 		Dim dblHumRatio As Double
-		Dim intType As Short
-		intType = 1
-		dblHumRatio = HumRat(PSia, DB, WB, dblRH, intType)
+		dblHumRatio = HumRat(PSia, DB, WB, 0, 1)
 		' Humid specific heat in Btu/lb·°F. Example: W = 0.01 gives 0.24447.
 		SpecHeat = 0.24 + dblHumRatio * 0.447
 	End Function
@@ -404,7 +397,6 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 	Private Function GetBuzzRatingCapFirstGuess() As Single
 		Dim sngCapacity As Single
 		Dim sngThermRes As Single
-		Dim sngAir As Single
 		Dim culmFPI As Double
 		On Error GoTo errHandler
 
@@ -420,10 +412,9 @@ Partial Public Class PRINOVIO_DXCoilBuzz
 		Dim dblNTU As Double = dblAreaRatio * intRows * sngFaceArea / (sngAirMassFlow * SpecHeat(sngBP, sngEDB, sngEWB))
 		Dim dblExpFactor As Double = 1 - System.Math.Exp(-dblNTU)
 
-		sngAir = sngAirMassFlow
 		' Sensible effectiveness estimate against saturated suction temperature. Example: 8,824
 		' lb/h * 0.244 * (1 - e^-2) * (80 - 40) is about 74,500 Btu/h.
-		sngCapacity = CSng(sngAir * SpecHeat(sngBP, sngEDB, sngEWB) * dblExpFactor * (sngEDB - sngSatSuctionTemp))
+		sngCapacity = CSng(sngAirMassFlow * SpecHeat(sngBP, sngEDB, sngEWB) * dblExpFactor * (sngEDB - sngSatSuctionTemp))
 
 		If bolEnableDebug Then WriteLine(intDebugFileNum, "GetBuzzRatingCapFirstGuess", String.Format("{0:0}", sngCapacity))
 
@@ -541,7 +532,6 @@ errHandler:
 		On Error GoTo errHandler
 		Dim sngVolume, sngVolMultiplier As Single
 		Dim strRefrigProp As String
-		Dim blnTrue As Boolean = True
 		Dim dblTemperature As Double
 		Dim dblPressure As Double
 		Dim dblVaporDensity As Double
@@ -600,7 +590,7 @@ errHandler:
 		' Both branches give lb/h and equal sngSCFM * 60 / 13.353531, because SetSCFM scaled
 		' sngSCFM by the same ratio. SetSCFM must run first, with the same sngBP, sngEDB and
 		' sngEWB. Example: 2000 cfm at 13.6 ft³/lb gives about 8,824 lb/h.
-		If bolCalcSCFM = blnTrue Then
+		If bolCalcSCFM Then
 			sngAirMassFlow = sngCFM * 60 / sngVolume
 		Else
 			sngAirMassFlow = sngCFM * 60 / sngVolMultiplier
